@@ -1,0 +1,5 @@
+Namespace FiringSequences
+''''''''''''''''''''''''''''
+Public Delegate Function FsqImExporterProvider() As IFsqImExporter
+''''''''''''''''''''''''''''
+End Namespace

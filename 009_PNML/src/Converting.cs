@@ -1,0 +1,65 @@
+namespace PNML {
+    using System;
+    using System.Drawing;
+    using PNML.Collections;
+
+    public sealed class Converting {
+        /// <summary>
+        /// Builds a subpage standing for the transition: one inner place reached from every input
+        /// and feeding every output, so each output gets its own transition to choose from.
+        /// </summary>
+        public static
+        PNMLPage Xor4Trans(PNMLTransition trans)
+        {
+            PNMLPage page = new PNMLPage(trans.Center, PNMLNode.DefaultSize, trans.Container);
+            page.Name        = trans.Name;
+            page.Description = trans.Description;
+            // Counts whether some input place and some output place are case sensitive; the inner
+            // place is case sensitive only when both are (csc reaches 2).
+            Int32    csc = 0;
+            foreach (PNMLPlace p in trans.PreDerefSet) {
+                if (p.IsCaseSensitive) {
+                    csc++;
+                    break;
+                }
+            }
+            foreach (PNMLPlace p in trans.PostDerefSet) {
+                if (p.IsCaseSensitive) {
+                    csc++;
+                    break;
+                }
+            }
+            var place = new PNMLPlace(false, csc==2, Point.Empty, PNMLRefOrPlace.DefaultSize, page.net);
+            foreach (PNMLTransPlaceArc a in trans.ConnectingArcs) {
+                switch (a.FullType) {
+                    case "inflow" :
+                        Connecting.Connect(a.placeNode, place, "outflow");
+                        break;
+                    case "outflow":
+                        // Linking two places inserts exactly one transition; it takes the weight
+                        // that the old transition gave this output place.
+                        PNMLTransition t = Connecting.Connect(a.placeNode, place, "inflow").Transitions.One;
+                        t.Weight = trans.OutputWeight(a.placeNode);
+                        break;
+                    case "biflow":
+                        Connecting.Connect(a.placeNode, place, "outflow");
+                        PNMLTransition t2 = Connecting.Connect(a.placeNode, place, "inflow").Transitions.One;
+                        t2.Weight = trans.OutputWeight(a.placeNode);
+                        break;
+                }
+            }
+
+            // Other arc types, such as store arcs, are copied onto every successor transition of
+            // the inner place, so this must run after the flow arcs have created those successors.
+            var postplace = place.Postset;
+            foreach (PNMLTransPlaceArc a in trans.ConnectingArcs) {
+                if (a.FullType!="inflow" && a.FullType!="outflow" && a.FullType!="biflow") {
+                    foreach (PNMLTransition succ in postplace) {
+                        Connecting.Connect(a.placeNode, succ, a.FullType);
+                    }
+                }
+            }
+            return page;
+        }
+    }
+}

@@ -1,0 +1,13 @@
+namespace PNML.Observation
+  {
+  public delegate void PNMLObjectObserver(PNMLObject obj);
+
+  public interface IPNMLObjectObserverProvider
+    { PNMLObjectObserver Updater();
+    }
+
+  public interface IPNMLObjectObservable
+    { void Attach(PNMLObjectObserver obs);
+      void Detach(PNMLObjectObserver obs);
+    }
+  }

@@ -1,0 +1,4 @@
+namespace PNML
+  {
+  public delegate bool PNMLTransitionProperty(PNMLTransition trans);
+  }

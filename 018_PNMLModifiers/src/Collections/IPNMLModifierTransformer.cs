@@ -1,0 +1,8 @@
+namespace PNMLModifiers.Collections
+{
+
+	/// <summary>
+	/// Mapping used by WithAll; it is applied each time Current is read.
+	/// </summary>
+	public delegate IPNMLModifier IPNMLModifierTransformer(IPNMLModifier value);
+}

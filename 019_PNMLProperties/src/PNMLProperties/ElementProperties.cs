@@ -1,0 +1,12 @@
+namespace PNMLProperties
+{
+	/// <summary>
+	/// Holds no state or members.
+	/// </summary>
+	public sealed class ElementProperties
+	{
+		public ElementProperties()
+		{
+		}
+	}
+}

@@ -1,0 +1,12 @@
+internal static class AssemblyVersionProvider
+{
+	/// <summary>
+	/// These build constants are compiled in as literals, so the version strings must be changed
+	/// together.
+	/// </summary>
+	internal const string VelvonixVersion = "2.1";
+	internal const int LatestAssemblySVNRevision = 4068;
+	internal const bool AssemblyHasUncommittedSVNChanges = false;
+	internal const string Version = "2.1.4068.0";
+	internal const string FileVersion = "2.1.4068.0";
+}

@@ -1,0 +1,9 @@
+using System;
+
+namespace PNMLUtilities
+{
+	/// <summary>
+	/// Delegate that represents a predicate.
+	/// </summary>
+	public delegate bool Predicate();
+}

@@ -1,0 +1,50 @@
+Imports PNMLUtilities
+
+Namespace UserControls
+Partial Class reportTabResources
+  Inherits System.Windows.Forms.UserControl
+
+  'UserControl overrides dispose to clean up the component list.
+  Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+    If disposing Then
+      If Not (components Is Nothing) Then
+        components.Dispose()
+      End If
+    End If
+    MyBase.Dispose(disposing)
+  End Sub
+
+  'Required by the Windows Form Designer
+  Private components As System.ComponentModel.IContainer
+
+  Friend WithEvents dgReportOnResources As DataGridWithSaving
+
+  'NOTE: The following procedure is required by the Windows Form Designer
+  'It can be modified using the Windows Form Designer.  
+  'Do not modify it using the code editor.
+  <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+    Me.components = New System.ComponentModel.Container
+    Me.dgReportOnResources = New DataGridWithSaving
+    Me.SuspendLayout()
+    '
+    'dgReportOnResources
+    '
+    Me.dgReportOnResources.CausesValidation = False
+    Me.dgReportOnResources.Dock = System.Windows.Forms.DockStyle.Fill
+    Me.dgReportOnResources.Location = New System.Drawing.Point(0, 0)
+    Me.dgReportOnResources.Name = "dgReportOnResources"
+    Me.dgReportOnResources.Size = New System.Drawing.Size(672, 488)
+    Me.dgReportOnResources.TabIndex = 10
+    '
+    'reportTabResources
+    '
+    Me.Controls.Add(Me.dgReportOnResources)
+    Me.Text = "Resource utilization"
+    Me.Name = "reportTabResources"
+    Me.Size = New System.Drawing.Size(672, 488)
+    Me.ResumeLayout(False)
+
+  End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,7 @@
+Imports Microsoft.VisualBasic
+Namespace Velvonix
+
+
+Partial Class RoleDefinitionDataGrid
+End Class
+End Namespace
