@@ -196,6 +196,10 @@ namespace PNML
       void RemoveDeleted();
     }
 
+  public interface IPNMLSelection : IPNMLSelectionRO, IPNMLSelectionWO
+    {
+    }
+
   public interface IPNMLTokenEnumerator
     { PNMLTokenContent Current { get; }
       bool MoveNext();
@@ -235,6 +239,17 @@ namespace PNML
       void RemoveBag(IPNMLTokenBag b);
     }
 
+  public interface IPNMLTokenBag : IPNMLTokenBagRO, IPNMLTokenBagWO
+    {
+    }
+
+  /// <summary>
+  /// Marks the nodes that can stand for either kind in a workflow: places and transitions.
+  /// </summary>
+  public interface IPNMLPlaceOrTransition
+    {
+    }
+
   public interface IVisitEPNML
     { void visit(PNMLObject obj);
       void visitNet(IPNMLNet net);
@@ -245,6 +260,7 @@ namespace PNML
       void visitPage(PNMLPage page);
       void visitPort(PNMLPort page);
       void visitBlock(PNMLBlock page);
+      void visitInPage(PNMLInPage inPage);
       void visitComment(PNMLComment comment);
       void visitRole(PNMLRole role);
     }

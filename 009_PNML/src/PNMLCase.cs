@@ -15,6 +15,19 @@ namespace PNML
 
         #endregion
 
+        /// <summary>
+        /// The type that token cases are checked against.
+        /// </summary>
+        public static System.Type Type
+        {
+            get { return typeof(PNMLCase); }
+        }
+
+        public bool OfTypeID(System.Type type)
+        {
+            return type.IsInstanceOfType(this);
+        }
+
         #region IComparable Members
 
         public int CompareTo(object obj)

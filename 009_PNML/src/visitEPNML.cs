@@ -24,6 +24,8 @@ namespace PNML
 
         public abstract void visitBlock(PNMLBlock Block);
 
+        public virtual void visitInPage(PNMLInPage inPage) { }
+
         public abstract void visitComment(PNMLComment page);
         
         public abstract void visitRole(PNMLRole role);

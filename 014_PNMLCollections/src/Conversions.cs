@@ -12,8 +12,7 @@ namespace PNML.Collections
         /// Flatten a sequence of sequences into a single set.
         /// </summary>
         public static IPNMLs<T>
-            Unnest<ET, T>(IPNMLEnumerable<ET> tss)
-            where ET : class, IPNMLEnumerable<T>
+            Unnest<T>(this IPNMLEnumerable<IPNMLs<T>> tss)
             where T : class
         {
             // The result is a set, so members repeated across inner sequences appear once.
@@ -29,7 +28,7 @@ namespace PNML.Collections
         /// </summary>
         [SuppressMessage("Microsoft.Maintainability", "CA1502:AvoidExcessiveComplexity")]
         public static IPNMLMapping<S, IPNMLs<T>> 
-            NestRange<S,T>(IPNMLMapping<S,T> map) 
+            NestRange<S,T>(this IPNMLMapping<S,T> map) 
             where S : class
             where T : class
         {
@@ -49,7 +48,7 @@ namespace PNML.Collections
         /// </summary>
         [SuppressMessage("Microsoft.Maintainability", "CA1502:AvoidExcessiveComplexity")]
         public static IPNMLMapping<T, IPNMLs<S>> 
-            Converse<S,T>(IPNMLMapping<S,IPNMLs<T>> map) 
+            Converse<S,T>(this IPNMLMapping<S,IPNMLs<T>> map) 
             where S : class
             where T : class
         {
@@ -72,7 +71,7 @@ namespace PNML.Collections
         /// Nest all and exchange.
         /// </summary>
         public static IPNMLMapping<T, IPNMLs<S>> 
-            Converse<S,T>(IPNMLMapping<S,T> map) 
+            Converse<S,T>(this IPNMLMapping<S,T> map) 
             where S : class
             where T : class 
         {

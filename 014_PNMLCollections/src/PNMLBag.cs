@@ -77,7 +77,7 @@ namespace PNML.Collections
         /// </summary>
         public T Any(IUniform01RandomGenerator gen)
         {
-            var limit = gen.Next * TotalCount;
+            var limit = gen.NextDouble * TotalCount;
             double s = 0;
             foreach (var o in this)
             {

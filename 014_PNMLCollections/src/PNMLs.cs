@@ -78,6 +78,14 @@ namespace PNML.Collections
         void Clear();
     }
 
+    public interface IPNMLs<T> : IPNMLsRO<T>, IPNMLsWO<T> where T : class
+    {
+    }
+
+    public interface IPNMLsCountable<T> : IPNMLs<T>, IPNMLsCountableRO<T> where T : class
+    {
+    }
+
     /// <summary>
     /// Pop removes or steps back past the most recent member; it yields null when empty.
     /// </summary>
@@ -110,6 +118,10 @@ namespace PNML.Collections
         void SetOriginal(T image, S original);
     }
 
+    public interface IPNMLBijection<S, T> : IPNMLBijectionRO<S, T>, IPNMLBijectionWO<S, T> where S : class where T : class
+    {
+    }
+
     /// <summary>
     /// Map each element of type <see cref="S"/> to an element of type <see cref="T"/>.
     /// </summary>
@@ -137,6 +149,10 @@ namespace PNML.Collections
     public interface IPNMLMappingWO<S, T> where S : class where T : class
     {
         void SetOf(S original, T image);
+    }
+
+    public interface IPNMLMapping<S, T> : IPNMLMappingRO<S, T>, IPNMLMappingWO<S, T> where S : class where T : class
+    {
     }
 
     /// <summary>
@@ -167,6 +183,10 @@ namespace PNML.Collections
         void Clear();
 
         void AddWeightedSet(IPNMLWeightedSetRO<T> ws);
+    }
+
+    public interface IPNMLWeightedSet<T> : IPNMLWeightedSetRO<T>, IPNMLWeightedSetWO<T> where T : class
+    {
     }
 
     /// <summary>
@@ -202,5 +222,9 @@ namespace PNML.Collections
         void Add(T elem);
 
         void Remove(T elem);
+    }
+
+    public interface IPNMLBag<T> : IPNMLBagRO<T>, IPNMLBagWO<T> where T : class
+    {
     }
 }

@@ -65,6 +65,10 @@ public Rectangle Snapped(Rectangle rect, HitTesting.RectangleHit where) {
           RectangleByC rectByC = new RectangleByC(rect);
           return new RectangleByC(Snapped(rectByC.Center),
             rectByC.Radius).ToRectangle; }
+      case HitTesting.RectangleHit.All:
+        lt = Snapped(lt);
+        rb = Snapped(rb);
+        break;
       default:
         int h = HitTesting.Horizontally(where);
         switch (h) {

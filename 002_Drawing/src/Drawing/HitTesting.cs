@@ -17,7 +17,8 @@ namespace Drawing
     public enum RectangleHit { Outside,
       LeftTop, CenterTop,  RightTop,
       LeftMiddle, Inside, RightMiddle,
-      LeftBottom, CenterBottom, RightBottom }
+      LeftBottom, CenterBottom, RightBottom,
+      All, None = Outside, OUTSIDE = Outside, AtCenter = Inside }
     /// <summary>
     /// Gives -1 for left, 1 for right, and 0 for centre columns, including Inside and Outside.
     /// </summary>

@@ -33,7 +33,7 @@ namespace Drawing
     public static Point Minus(Point p, Point q) { return Plus(p, Minus(q)); }
     public static bool Within(Size s, Size t) {
       return Within(s.Width,t.Width) && Within(s.Height,t.Height); }
-    public static bool AsNearAs(Point p, Point q, Size tolerance) {
+    public static bool AsNearAs(this Point p, Point q, Size tolerance) {
       return Math.Abs(p.X-q.X) <= tolerance.Width &&
         Math.Abs(p.Y-q.Y) <= tolerance.Height; }
     /// <summary>
@@ -48,9 +48,9 @@ namespace Drawing
       return HasNegativeCoordinates(r.Location); }
     #endregion
     #region Typecasting (integral -> floating point)
-    public static PointF ToF(Point pt) { return new PointF(pt.X,pt.Y); }
-    public static SizeF ToF(Size sz) { return new SizeF(sz.Width,sz.Height); }
-    public static RectangleF ToF(Rectangle rect) { return new RectangleF(
+    public static PointF ToF(this Point pt) { return new PointF(pt.X,pt.Y); }
+    public static SizeF ToF(this Size sz) { return new SizeF(sz.Width,sz.Height); }
+    public static RectangleF ToF(this Rectangle rect) { return new RectangleF(
       rect.Left,rect.Top,rect.Width,rect.Height); }
     #endregion
     #region Vector-operation

@@ -20,4 +20,7 @@ namespace PNML.Collections
   public interface IPNMLPlaceMarkingWO : IRecursivelyClearable
     { void ClearCased();
     }
+  public interface IPNMLPlaceMarking : IPNMLPlaceMarkingRO, IPNMLPlaceMarkingWO
+    {
+    }
   }

@@ -58,4 +58,8 @@ namespace PNML.Collections
       PNMLJob RemoveSomeMatchIfNext(PNMLTransition trans,IPNMLJobSpec jobSpec);
       void Clear(PNMLTransition trans);
     }
+
+  public interface IPNMLTimedTransitionMarking : IPNMLTimedTransitionMarkingRO, IPNMLTimedTransitionMarkingWO
+    {
+    }
   }

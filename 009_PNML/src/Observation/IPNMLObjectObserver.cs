@@ -10,4 +10,8 @@ namespace PNML.Observation
     { void Attach(PNMLObjectObserver obs);
       void Detach(PNMLObjectObserver obs);
     }
+
+  public interface IPNMLObjectObservatory : IPNMLObjectObservable, IPNMLObjectObserverProvider
+    {
+    }
   }

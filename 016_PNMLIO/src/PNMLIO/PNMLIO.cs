@@ -43,7 +43,7 @@ namespace PNMLIO
         /// <summary>
         /// Uses CancelOnError, so the first schema error stops the load.
         /// </summary>
-        public static PNMLDocument Import(XmlReader reader, IPNMLExtensionSerializer extSerializer)
+        public static PNMLDocument Import(XmlReader reader, IPNMLExtensionSerializer extSerializer = null)
         {
             return Import2(reader, CancelOnError, extSerializer);
         }
@@ -57,7 +57,7 @@ namespace PNMLIO
             reader.Close();
             return pdr.Document;
         }
-        public static void Export(PNMLDocument doc, XmlWriter writer, IPNMLExtensionSerializer extSerializer)
+        public static void Export(PNMLDocument doc, XmlWriter writer, IPNMLExtensionSerializer extSerializer = null)
         {
             // No validation handler is passed because writing does not validate.
             var pwr = new PNMLDocumentSerializer(null, extSerializer);
