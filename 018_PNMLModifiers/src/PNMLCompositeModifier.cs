@@ -7,13 +7,13 @@ namespace PNMLModifiers
 	{
 		public IPNMLsRO<IPNMLModifier> Members { get { return _members; } }
 		private readonly IPNMLs<IPNMLModifier> _members = new PNMLs<IPNMLModifier>();
-		protected PNMLCompositeModifier(IPNMLModifier[] members)
+		protected PNMLCompositeModifier(params IPNMLModifier[] members)
 		{ foreach (IPNMLModifier m in members) _members.Add(m); }
 	}
 
 	public class PNMLConditionalAndModifier : PNMLCompositeModifier 
 	{
-		public PNMLConditionalAndModifier(IPNMLModifier[] members) : base(members) {}
+		public PNMLConditionalAndModifier(params IPNMLModifier[] members) : base(members) {}
 
 		public override bool Applies(IPNMLSelectionRO sel)
 		{

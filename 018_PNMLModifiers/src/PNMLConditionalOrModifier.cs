@@ -9,7 +9,7 @@ namespace PNMLModifiers
   {
 
     public PNMLConditionalOrModifier
-      (IPNMLModifier[] members)
+      (params IPNMLModifier[] members)
       : base(members)
     {
       // empty

@@ -17,7 +17,7 @@ namespace PNMLModifiers
         /// </summary>
         /// <param name="members"> the modifiers given</param>
         /// <param name="prop">Property to check</param>
-        public PNMLIfPropertyHolds(IPNMLProperty prop, IPNMLModifier[] members)
+        public PNMLIfPropertyHolds(IPNMLProperty prop, params IPNMLModifier[] members)
             : base(members)
         { _property = prop; }
 

@@ -73,7 +73,7 @@ namespace PNMLModifiers {
                 latest = next;
             }
             // The final point is never tested as a middle point, so it is added unconditionally.
-            newPoints.Add(supPoints[supPoints.Count - 1]);
+            newPoints.Add(supPoints[supPoints.Count]);
 
             // A dropped point is the only way the counts differ, so this tells whether anything
             // changed.

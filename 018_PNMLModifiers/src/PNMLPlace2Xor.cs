@@ -3,8 +3,6 @@ using PNML;
 using PNML.Collections;
 using System.Drawing;
 using PNMLProperties;
-using PNMLProperties.extensions;
-using PNML.extensions;
 
 namespace PNMLModifiers
 {

@@ -9,7 +9,7 @@ namespace PNMLModifiers
     /// </summary>
     public class PNMLRandomModifier : PNMLCompositeModifier
     {
-        public PNMLRandomModifier(IPNMLModifier[] members) : base(members)
+        public PNMLRandomModifier(params IPNMLModifier[] members) : base(members)
         { }
 
         public override bool Applies(IPNMLSelectionRO sel)

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using PNML;
 using PNML.Collections;
 using PNMLProperties;
-using PNMLProperties.extensions;
 
 namespace PNMLModifiers
 {

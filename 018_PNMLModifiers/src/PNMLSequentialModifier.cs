@@ -5,7 +5,7 @@ namespace PNMLModifiers
 {
 	public class PNMLSequentialModifier : PNMLCompositeModifier
 	{
-		public PNMLSequentialModifier(IPNMLModifier[] members) : base(members)
+		public PNMLSequentialModifier(params IPNMLModifier[] members) : base(members)
 		{
 		}
 		/// <summary>

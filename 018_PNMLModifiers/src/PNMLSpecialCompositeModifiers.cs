@@ -18,7 +18,7 @@ namespace PNMLModifiers {
     /// Repeats the members in order until the first one no longer applies.
     /// </summary>
     public class PNMLFixedPointModifier : PNMLCompositeModifier {
-        public PNMLFixedPointModifier(IPNMLModifier[] members) : base(members) { }
+        public PNMLFixedPointModifier(params IPNMLModifier[] members) : base(members) { }
 
         public override bool Applies(IPNMLSelectionRO/*!*/ sel) {
             // nothing can change if the first one does not apply

@@ -9,7 +9,7 @@ namespace PNMLModifiers {
     public class PNMLUntilPropertyHolds : PNMLCompositeModifier {
         private readonly IPNMLProperty/*!*/ _property;
 
-        public PNMLUntilPropertyHolds(IPNMLProperty/*!*/ prop, IPNMLModifier[] members)
+        public PNMLUntilPropertyHolds(IPNMLProperty/*!*/ prop, params IPNMLModifier[] members)
             : base(members) {
             _property = prop;
         }

@@ -8,7 +8,7 @@ namespace PNMLModifiers {
     : PNMLCompositeModifier {
 
     public PNMLUntilSameSelectionModifier
-      (IPNMLModifier[] members) : base(members) {
+      (params IPNMLModifier[] members) : base(members) {
         // EMPTY
     }
 

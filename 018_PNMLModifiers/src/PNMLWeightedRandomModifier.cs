@@ -7,7 +7,7 @@ namespace PNMLModifiers {
         private readonly IPNMLWeightedSet<IPNMLModifier/*!*/>/*!*/ _weightedMembers =
             new PNMLWeightedSet<IPNMLModifier/*!*/>();
 
-        public PNMLWeightedRandomModifier(IPNMLModifier[] members) : base(members) { }
+        public PNMLWeightedRandomModifier(params IPNMLModifier[] members) : base(members) { }
 
         /// <summary>
         /// Picks one applying member at random, weighted by its set weight, and applies it once.

@@ -10,7 +10,7 @@ namespace PNMLModifiers {
     public class PNMLWhilePropertyHolds : PNMLCompositeModifier {
         private readonly IPNMLProperty/*!*/ _property;
 
-        public PNMLWhilePropertyHolds(IPNMLProperty/*!*/ prop, IPNMLModifier[] members)
+        public PNMLWhilePropertyHolds(IPNMLProperty/*!*/ prop, params IPNMLModifier[] members)
             : base(members) {
             _property = prop;
         }

@@ -1,5 +1,5 @@
 using Drawing;
-using Drawing.HitTesting;
+using static Drawing.HitTesting;
 
 namespace PNMLModifiers
 {
