@@ -7,9 +7,6 @@ using System.Drawing.Drawing2D;
 using PNML;
 using PNML.Collections;
 
-using PNMLGenerics;
-using PNMLGenerics.Collections;
-
 using Drawing;
 
 using PNMLUtilities;

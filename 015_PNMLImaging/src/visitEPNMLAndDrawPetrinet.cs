@@ -40,7 +40,7 @@ namespace PNMLImaging
             if (!IsVisible(place)) { return; }
             System.Drawing.Rectangle rect = new System.Drawing.Rectangle(place.Left, place.Top, place.Width, place.Height);
 
-            Drawing.ConnectorStyle style = StyleToUse(place);
+            ConnectorStyle style = StyleToUse(place);
             System.Drawing.Color fillColor = fillToUse(place);
 
             // A store is drawn as a cylinder and returns early, so its tokens are never drawn.
@@ -93,7 +93,7 @@ namespace PNMLImaging
 
                 // The top ellipse is outlined again at width 1 after the body fill, restoring its
                 // lower half, which the body rectangle painted over.
-                Drawing.ConnectorStyle topEndStyle = style.Clone();
+                ConnectorStyle topEndStyle = style.Clone();
                 topEndStyle.LineWidth = 1;
                 Canvas.DrawEllipse(topEndStyle, rect.X, rect.Y, rect.Width, 2 * endsOffset);
 
@@ -115,7 +115,7 @@ namespace PNMLImaging
             if (!IsVisible(refPlace)) { return; }
             System.Drawing.Rectangle rect = new System.Drawing.Rectangle(refPlace.Left, refPlace.Top, refPlace.Width, refPlace.Height);
 
-            Drawing.ConnectorStyle style = StyleToUse(refPlace);
+            ConnectorStyle style = StyleToUse(refPlace);
             System.Drawing.Color fillColor = fillToUse(refPlace);
 
             // Reference places: shadow and fill first, then a bold letter naming the arc type,
@@ -161,7 +161,7 @@ namespace PNMLImaging
         {
             if (!IsVisible(trans)) { return; }
 
-            Drawing.ConnectorStyle style = StyleToUse(trans);
+            ConnectorStyle style = StyleToUse(trans);
             System.Drawing.Color fillColor = fillToUse(trans);
             // Bounds is copied into placeHolder, so the offset below moves only the shadow, not
             // trans.Bounds.
@@ -215,7 +215,7 @@ namespace PNMLImaging
             {
                 // The ring is drawn on a clone at width 1 so the outline style passed in stays
                 // unchanged.
-                Drawing.ConnectorStyle timedCS = style.Clone();
+                ConnectorStyle timedCS = style.Clone();
                 timedCS.LineWidth = 1;
                 if (trans.IsEmitter || trans.IsCollector)
                 {
@@ -256,7 +256,7 @@ namespace PNMLImaging
         {
             if (!IsVisible(page)) { return; }
 
-            Drawing.ConnectorStyle style = StyleToUse(page);
+            ConnectorStyle style = StyleToUse(page);
             System.Drawing.Color fillColor = fillToUse(page);
             System.Drawing.Rectangle placeHolder = page.Bounds;
             placeHolder.Offset(shadowOffset.Width, shadowOffset.Height);
@@ -277,7 +277,7 @@ namespace PNMLImaging
         {
             if (!IsVisible(page)) { return; }
 
-            Drawing.ConnectorStyle style = StyleToUse(page);
+            ConnectorStyle style = StyleToUse(page);
             System.Drawing.Color fillColor = fillToUse(page);
             System.Drawing.Rectangle placeHolder = page.Bounds;
             if (Features.DrawShadows.Value)
@@ -294,12 +294,12 @@ namespace PNMLImaging
         }
 
 
-        private void drawMagnifier(PNML.PNMLNode page, Drawing.ConnectorStyle mycs)
+        private void drawMagnifier(PNML.PNMLNode page, ConnectorStyle mycs)
         {
             // Integer division happens before the conversion: a 40x30 node gives 30/6 = 5, so the
             // lens has radius 5.
             float rad = System.Convert.ToSingle(Math.Min(page.Width, page.Height) / 6);
-            Drawing.ConnectorStyle cs = mycs.Clone();
+            ConnectorStyle cs = mycs.Clone();
             cs.LineWidth = 1;
             // The lens is centred at half a radius up-left of the node centre, leaving room for
             // the handle.
@@ -312,7 +312,7 @@ namespace PNMLImaging
             Canvas.DrawLine(cs, handleBegin.X, handleBegin.Y, handleBegin.X + 2 * radOffset, handleBegin.Y + 2 * radOffset);
         }
 
-        private void drawTokens(PNML.PNMLNode node, int nrTokens, Drawing.ConnectorStyle mycs)
+        private void drawTokens(PNML.PNMLNode node, int nrTokens, ConnectorStyle mycs)
         {
             // An empty marking draws nothing, not even a count.
             if (nrTokens == 0) { return; }

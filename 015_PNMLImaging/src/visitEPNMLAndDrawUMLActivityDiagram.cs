@@ -12,7 +12,7 @@ namespace PNMLImaging
 	{
 		public visitEPNMLAndDrawUMLActivityDiagram(GdiPlusCanvas g) : base(g) {}
 		
-		protected static Color barColor;
+		protected static Color barColor = Color.Black;
 		protected static Size barSize = new Size(8, 40);
 		protected static Size endPlaceSize = new Size(26, 26);
 		protected static Size startPlaceSize = new Size(16, 16);

@@ -2,8 +2,6 @@ using System.Data;
 using PNML;
 
 using PNML.Collections;
-using PNMLMsgs;
-using PNMLInfra;
 
 namespace PNMLTokenGame
 {

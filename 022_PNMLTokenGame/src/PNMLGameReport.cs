@@ -3,6 +3,7 @@ using System.Data;
 using System.Collections;
 
 using PNML;
+using PNML.Collections;
 
 namespace PNMLTokenGame {
 	/// <summary> records (accumulates) case handling data of a PNMLGame. </summary>

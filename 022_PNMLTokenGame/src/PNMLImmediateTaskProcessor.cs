@@ -1,8 +1,6 @@
 using System;
 using System.Linq;
 
-using PNMLMsgs;
-using PNMLInfra;
 using PNML.Collections;
 
 namespace PNMLTokenGame

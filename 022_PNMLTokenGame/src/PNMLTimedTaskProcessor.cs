@@ -1,8 +1,6 @@
 using System;
 using System.Linq;
 
-using PNMLInfra;
-using PNMLMsgs;
 
 using PNML;
 using PNML.Collections;

@@ -4,8 +4,6 @@ using PNML;
 
 using PNML.Collections;
 
-using PNMLMsgs;
-using PNMLInfra;
 
 namespace PNMLTokenGame
 {

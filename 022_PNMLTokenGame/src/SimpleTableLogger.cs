@@ -5,8 +5,6 @@ using PNML;
 
 using PNML.Collections;
 
-using PNMLMsgs;
-using PNMLInfra;
 
 namespace PNMLTokenGame
 {

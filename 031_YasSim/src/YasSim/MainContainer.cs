@@ -163,6 +163,20 @@ namespace YasSim {
       return nrGenerations > maxGenerated || nrCompletions > maxCompleted || game.TaskProcessor.NextConsumptionTime() > maxTime;
     }
     
+    /// <summary>
+    /// The rows in the order of the table's view, with the net objects (the from/to transitions,
+    /// the role) as their text: WriteXml writes rows in table order and cannot write such objects.
+    /// </summary>
+    static DataTable writable(DataTable table) {
+      var sorted = table.DefaultView.ToTable();
+      var result = sorted.Clone();
+      foreach (DataColumn col in result.Columns)
+        if (!col.DataType.IsPrimitive && col.DataType != typeof(string)) col.DataType = typeof(string);
+      foreach (DataRow row in sorted.Rows)
+        result.Rows.Add(Array.ConvertAll(row.ItemArray, v => v is DBNull || v is ValueType || v is string ? v : v.ToString()));
+      return result;
+    }
+
     static void readAndSimulate(TextReader irdr) {
       var doc = PNMLIO.PNMLIO.Import(new XmlTextReader(irdr), null);
       if (doc == null) return;
@@ -223,8 +237,8 @@ namespace YasSim {
       var markingTable = report.RolesToTable();
       markingTable.DefaultView.Sort = "% busy DESC";
       var results = new DataSet("yassim");
-      results.Tables.Add(caseTable);
-      results.Tables.Add(markingTable);
+      results.Tables.Add(writable(caseTable));
+      results.Tables.Add(writable(markingTable));
       var xtw = new XmlTextWriter(Console.Out);
       xtw.Formatting = System.Xml.Formatting.Indented;
       results.WriteXml(xtw);
