@@ -109,8 +109,7 @@ namespace BaseControls {
 
     private void markValidity() {
       if (this.IsValid) {
-        // Assigning ForeColor to itself does not undo an earlier red.
-        this.ForeColor = this.ForeColor;
+        this.ResetForeColor();
       } else {
         this.ForeColor = Color.Red;
       }

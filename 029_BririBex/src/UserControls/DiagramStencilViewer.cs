@@ -12,7 +12,6 @@ using PNMLIO;
 using PNMLTokenGame;
 using PNMLUtilities;
 using PNMLImaging;
-using PNMLGenerics;
 
 #endregion
 

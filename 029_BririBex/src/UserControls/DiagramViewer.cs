@@ -555,7 +555,7 @@ namespace BririBex.UserControls
         private GdiPlusCanvas _canvas = new GdiPlusCanvas();
         private void drawPetrinet(Graphics g) {
             try  {
-                if( Features.ExperimentalMode ) {
+                if( PNMLUtilities.Features.ExperimentalMode ) {
                     var bb = this.EditState.Net.ContentAsSelection.BoundingBox ;
                     g.DrawRectangle(new System.Drawing.Pen(Color.Bisque),bb);
                     g.DrawRectangle(new System.Drawing.Pen(Color.Beige),Grid().Expanded(bb));

@@ -31,7 +31,7 @@ namespace BaseControls.UserControls
 		[System.Diagnostics.DebuggerStepThrough]
 		private void InitializeComponent()
 		{
-			this.tbText = new BaseControls.AutoScrollingTextBox();
+			this.tbText = new BaseControls.UserControls.AutoScrollingTextBox();
 			this.SuspendLayout();
 			// 
 			// tbText
