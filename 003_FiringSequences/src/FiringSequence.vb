@@ -291,11 +291,11 @@ Public Class FiringSequence : Implements Xml.Serialization.IXmlSerializable
         Dim isConsume As Boolean
         Dim transId As String
         Dim transition As PNMLTransition = Nothing
-        Dim ne As PNMLNetElement
+        Dim ne As PNMLElement
         Dim processingTime As Double
         Dim cp, tokenPlaceId As String
         Dim tokenPlaceNod As Xml.XmlNode
-        Dim tokenPlace As PNMLNetElement
+        Dim tokenPlace As PNMLElement
         Dim p As PNMLPlace
         Dim markedPlaces As PNMLPlaceMarking
 

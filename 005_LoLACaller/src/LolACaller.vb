@@ -1,6 +1,6 @@
 Imports PNML
 Imports PNMLIO
-Imports PNMLIO.PNMLIO
+Imports PNML2Lola.IO
 Imports System.IO
 Imports System.Reflection
 Imports System.Diagnostics

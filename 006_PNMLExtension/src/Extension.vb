@@ -17,5 +17,32 @@ Partial Public MustInherit Class Extension
     Public Sub New()
     End Sub
 
+    ''' <summary>
+    ''' The namespace of the tool whose toolspecific data this extension handles.
+    ''' </summary>
+    Public MustOverride ReadOnly Property ToolNamespace() As System.Uri Implements PNMLIO.IPNMLExtensionSerializer.ToolNamespace
+
+    Private Sub implementsExtensionSerializer_ReadXml(ByVal node As Xml.XmlNode, ByVal obj As IPNMLObject) Implements PNMLIO.IPNMLExtensionSerializer.ReadXml
+        readXml(node, CType(obj, PNMLObject))
+    End Sub
+    Private Sub implementsExtensionSerializer_WriteXml(ByVal wtr As Xml.XmlWriter, ByVal obj As IPNMLObject) Implements PNMLIO.IPNMLExtensionSerializer.WriteXml
+        writeXml(wtr, CType(obj, PNMLObject))
+    End Sub
+    ''' <summary>
+    ''' Reads this extension's data for obj from node.
+    ''' </summary>
+    Protected MustOverride Sub readXml(ByVal node As Xml.XmlNode, ByVal obj As PNMLObject)
+    ''' <summary>
+    ''' Writes this extension's data for obj to wtr.
+    ''' </summary>
+    Protected MustOverride Sub writeXml(ByVal wtr As Xml.XmlWriter, ByVal obj As PNMLObject)
+
+    ''' <summary>
+    ''' The editors this extension offers for obj; none by default.
+    ''' </summary>
+    Public Overridable Function GetLabelEditors(ByVal obj As PNMLObject) As LabelEditor()
+        Return New LabelEditor(-1) {}
+    End Function
+
 End Class
 End Namespace

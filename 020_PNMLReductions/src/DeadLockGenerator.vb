@@ -12,33 +12,31 @@ Public Class DeadlockGenerator
     Inherits FiringSequences.FiringSequenceGenerator
 
 #Region " Applies "
-    Protected Overloads Overrides ReadOnly Property Applies(ByVal sel As PNML.IPNMLSelectionRO) As Boolean
-        Get
-            Dim p2 As New PNMLClassChecks.NodesWithSpecialArcs
-            ' Nets containing pages are rejected.
-            If Not sel.Pages.IsEmpty() Then Return False
-            If p2.Applies(sel) Then Return False
+    Public Overrides Function Applies(ByVal sel As PNML.IPNMLSelectionRO) As Boolean
+        Dim p2 As New PNMLClassChecks.NodesWithSpecialArcs
+        ' Nets containing pages are rejected.
+        If Not sel.Pages.IsEmpty() Then Return False
+        If p2.Applies(sel) Then Return False
 
-            ' lola can't guarantee the validity of the firing sequences if xors are present
-            Dim p As New PNMLClassChecks.ContainsXORs
-            If p.Applies(sel) Then Return False
+        ' lola can't guarantee the validity of the firing sequences if xors are present
+        Dim p As New PNMLClassChecks.ContainsXORs
+        If p.Applies(sel) Then Return False
 
-            Return True
-        End Get
-    End Property
+        Return True
+    End Function
 #End Region
 
 #Region " Derived Executors "
-    Protected Overrides Function Execute(ByVal sel As PNML.IPNMLSelectionRO) As FiringSequence
-        Return Execute(sel.Net)
+    Public Overrides Function Execute(ByVal sel As PNML.IPNMLSelectionRO) As FiringSequence
+        Return Execute(CType(sel.Net, PNML.PNMLNet))
     End Function
-    Protected Overrides Function Execute(ByVal net As PNML.PNMLNet) As FiringSequence
+    Public Overrides Function Execute(ByVal net As PNML.PNMLNet) As FiringSequence
         If Not Applies(net.ContentAsSelection) Then Return Nothing
 
         ' Reductions run on a cloned document, so the caller's net stays unchanged.
         Dim doc As PNML.PNMLDocument = CType(net.Clone, PNML.PNMLDocument)
-        Dim sel As PNML.IPNMLSelection = doc.Net.ContentAsSelection
-        Dim rexec As New ReductionExecuter(New PNMLModifiers.PNMLReduction() {
+        Dim sel As PNML.IPNMLSelection = doc.ContentAsSelection
+        Dim rexec As New ReductionExecuter(New IPNMLReduction() {
             New Murata.EliminationOfSelfLoopPlacesStep,
             New Murata.EliminationOfSelfLoopTransitionsStep,
             New Murata.FusionOfParallelPlaces,

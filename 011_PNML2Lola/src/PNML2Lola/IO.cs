@@ -80,11 +80,11 @@ namespace PNML2Lola
                 if (lolaString.IndexOf(";",index+1)>0)
                 {
                     s=lolaString.Substring(index+1,lolaString.IndexOf(";",index+1)-(index+1)).Trim();
-                    index=lolaString.IndexOf(";",index+1);
                     String lolaProp=s.Substring(0,s.IndexOf(" "));
 
                     if (lolaProp.ToUpper()=="MARKING")
                     {
+                        index=lolaString.IndexOf(";",index+1);
                         // Drops the seven characters of "MARKING".
                         s=s.Substring(7).Trim();
                         String[] markings=s.Split(",".ToCharArray());
