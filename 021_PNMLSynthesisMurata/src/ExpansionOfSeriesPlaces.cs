@@ -1,6 +1,5 @@
 using PNMLProperties;
 using PNML;
-using PNMLGenerics;
 using PNMLModifiers;
 
 namespace PNMLSynthesis.Murata

@@ -2,7 +2,6 @@ using PNML;
 using PNML.Collections;
 using PNMLModifiers;
 using PNMLProperties;
-using PNMLGenerics;
 using PNMLClassChecks;
 
 namespace PNMLSynthesis.Murata

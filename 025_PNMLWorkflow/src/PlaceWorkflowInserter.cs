@@ -1,5 +1,6 @@
 namespace PNMLWorkflow {
     using PNML;
+    using PNML.Collections;
     
     
     /// <summary>

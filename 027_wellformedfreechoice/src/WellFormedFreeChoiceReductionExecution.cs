@@ -6,12 +6,12 @@ namespace wellformedfreechoice
     /// <summary>
     /// The repeated execution of the reduction mechanisms for well-formed free choice systems
     /// </summary>
-    public class WellFormedFreeChoiceReductionExecution : PNMLUntilSameSelectionModifier
+    public class WellFormedFreeChoiceReduction : PNMLUntilSameSelectionModifier
     {
         /// <summary>
         /// Applies the reduction step until the selection stops changing.
         /// </summary>
-        public WellFormedFreeChoiceReductionExecution()
+        public WellFormedFreeChoiceReduction()
             : base(new WellFormedFreeChoiceReductionStep())
         { }
 

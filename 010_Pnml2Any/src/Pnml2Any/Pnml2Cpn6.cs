@@ -20,7 +20,10 @@ namespace Pnml2Any
             System.Drawing.Bitmap bmp = Imager.BitmapWithNet(doc, false, 1.0f);
 
             Stream stream = Console.OpenStandardOutput();
-            bmp.Save(stream, Utilities.ImageFormat("." + _extension));
+            // Encoders such as TIFF seek back while writing, which standard output cannot do.
+            MemoryStream ms = new MemoryStream();
+            bmp.Save(ms, Utilities.ImageFormat("." + _extension));
+            ms.WriteTo(stream);
             stream.Close();
         }
 

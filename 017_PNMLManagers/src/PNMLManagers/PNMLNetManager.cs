@@ -13,7 +13,7 @@ namespace PNMLManagers
         /// Shared no-op returned for every unknown name; it is built with false, which the registry
         /// contract treats as not applicable.
         /// </summary>
-        static readonly IPNMLModifier neverApply = new PNMLModifiers.PNMLNonModifier(false);
+        protected static readonly IPNMLModifier neverApply = new PNMLModifiers.PNMLNonModifier(false);
 
         /// Note: NEVER return null, always succeed with an applicable modifier (or a no-op which is most often not applicable!).
         /// This helps avoiding a lot of specific null-test in the GUI EventListener. (Also the old Velvonix fell that way.)
@@ -49,7 +49,7 @@ namespace PNMLManagers
             if (nonRecursive == null) return null;
             // Wrapping happens lazily on first lookup; later lookups of the same name return the
             // cached wrapper instead of wrapping again.
-            if (base.Of(name) == null)
+            if (base.Of(name) == neverApply)
             {
                 SetOf(name, nonRecursive);
             }

@@ -84,6 +84,7 @@ namespace SyncProduct{
             // once fewer than two suitable pages remain.
             Pages[0].Delete();
             Pages[1].Delete();
+            sel.RemoveDeleted();
         }
 
         private PNMLPage synchProduct(IPNMLNet n1, IPNMLNet n2, IPNMLSelection sel)
