@@ -31,7 +31,7 @@ namespace LoLA.Tests
         [Fact]
         public void ExportToLolaThenImportLolaGivesTheSameNet()
         {
-            // p1 (2 tokens) -2-> t1 -> p2 -> t2 -> p1
+            // t0 -> p1 (2 tokens) -2-> t1 -> p2 -> t2: t0 consumes nothing, t2 produces nothing
             var doc = new PNMLDocument();
             var p1 = new PNMLPlace(false, false, new Point(50, 50), new Size(20, 20), doc);
             var t1 = new PNMLTransition(false, new Point(100, 50), new Size(20, 20), doc);
@@ -40,7 +40,8 @@ namespace LoLA.Tests
             L(Connecting.Connect(p1, t1).Arcs).Cast<PNMLTransPlaceArc>().Single().SetNrTokensConsumed(2);
             Connecting.Connect(t1, p2);
             Connecting.Connect(p2, t2);
-            Connecting.Connect(t2, p1);
+            var t0 = new PNMLTransition(false, new Point(0, 50), new Size(20, 20), doc);
+            Connecting.Connect(t0, p1);
             p1.Marking.Add(new PNMLTokenContent());
             p1.Marking.Add(new PNMLTokenContent());
 

@@ -127,7 +127,8 @@ namespace PNML2Lola
             while (state.ToUpper()=="TRANSITION")
             {
                 state= lolaTextLine.Substring(0,lolaTextLine.IndexOf(" ")).Trim();
-                lolaTextLine= lolaTextLine.Substring(lolaTextLine.IndexOf(" ")).Trim();
+                // The space left behind lets an empty CONSUME list end the statement.
+                lolaTextLine= lolaTextLine.Substring(lolaTextLine.IndexOf(" ")).Trim() + " ";
                 index2++;
                 // Transitions sit in one row 42 units apart starting at X 60, Y 32, clear of the
                 // place column at X 20.
@@ -144,7 +145,7 @@ namespace PNML2Lola
                 //consume tokens from...
                 if (state.ToUpper()=="CONSUME")
                 {
-                    String[] places=lolaTextLine.Split(",".ToCharArray());
+                    String[] places=lolaTextLine.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
                     foreach(String place in places)
                     {
                         // Entries are "place:weight"; the place must already be declared, since
@@ -155,7 +156,7 @@ namespace PNML2Lola
                         pnmlRef.SetNrTokensConsumed(int.Parse(@s1));
                     }
                     //there could be more text
-                    lolaTextLine = lolaString.Substring(index+1,lolaString.IndexOf(";",index+1)-(index+1)).Trim();
+                    lolaTextLine = lolaString.Substring(index+1,lolaString.IndexOf(";",index+1)-(index+1)).Trim() + " ";
                     index=lolaString.IndexOf(";",index+1);
                     // next state
                     state = lolaTextLine.Substring(0,lolaTextLine.IndexOf(" "));
@@ -166,7 +167,7 @@ namespace PNML2Lola
                 //produce tokens from...
                 if (state.ToUpper()=="PRODUCE")
                 {
-                    String[] places=lolaTextLine.Split(",".ToCharArray());
+                    String[] places=lolaTextLine.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
                     foreach(String place in places)
                     {
                         String @s1= place.Split(":".ToCharArray())[1].Trim();
