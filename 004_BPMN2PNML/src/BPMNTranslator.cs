@@ -28,7 +28,7 @@ namespace BPMN2PNML
 		/// These filters are static, so every Translator shares one instance of each stylesheet
 		/// filter.
 		/// </summary>
-		static readonly XsltXmlFilter bpml2pnmlFilter = new XsltXmlFilter("XSLT\\PNMLs<PNMLElement>.xsl");
+		static readonly XsltXmlFilter bpml2pnmlFilter = new XsltXmlFilter("XSLT\\PNMLElements.xsl");
 		static readonly XsltXmlFilter pnmlSubnetReductionFilter = new XsltXmlFilter("XSLT\\ReplaceSimpleSubnets.xsl");
 		static readonly XsltXmlFilter pnmlBiflowRemovalFilter = new XsltXmlFilter("XSLT\\FromBiflowToSingleFlow.xsl");
 	}

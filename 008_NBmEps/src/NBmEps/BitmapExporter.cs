@@ -126,12 +126,13 @@ namespace NBmEps
                 // this prevents it from finding a bmeps.exe that might
                 // be in a large dev tree
                 DirectoryInfo[] diNb = di.GetDirectories("NBmEps");
-                // When an NBmEps directory exists at this level, the search continues from inside
-                // it.
+                // When an NBmEps directory exists at this level, its dll-bin is searched instead;
+                // the walk up goes on from this level.
+                DirectoryInfo dir = di;
                 if (diNb.Length > 0)
-                    di = diNb[0];
+                    dir = diNb[0];
 
-                DirectoryInfo[] dirs = di.GetDirectories("dll-bin");
+                DirectoryInfo[] dirs = dir.GetDirectories("dll-bin");
                 if (dirs.Length > 0)
                 {
                     FileInfo[] fileInfos = dirs[0].GetFiles("bmeps.exe");
