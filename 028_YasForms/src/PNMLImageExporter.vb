@@ -62,6 +62,18 @@ Public Class PNMLImageExporter
         End Set
     End Property
 
+    ''' <summary>
+    ''' The caption of the save dialog.
+    ''' </summary>
+    Public Property Title() As String
+        Get
+            Return sfdExport.Title
+        End Get
+        Set(ByVal value As String)
+            sfdExport.Title = value
+        End Set
+    End Property
+
     Public Function Save(ByVal sel As PNML.IPNMLSelectionRO, ByVal asUmlAd As Boolean) As Boolean
 
         ' Suggests the net's own file name, without its extension, as the default.

@@ -138,7 +138,7 @@ Public Class PNMLImporter
                     result = res
                 Case Else
                     Dim rdr As New System.IO.StreamReader(filename)
-                    result = PNMLIO.PNMLIO.ImportLola(rdr)
+                    result = PNML2Lola.IO.ImportLola(rdr)
             End Select
             Return result
 ExitPoint:

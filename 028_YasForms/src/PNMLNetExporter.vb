@@ -64,6 +64,18 @@ Public Class PNMLNetExporter
         End Set
     End Property
 
+    ''' <summary>
+    ''' The caption of the save dialog.
+    ''' </summary>
+    Public Property Title() As String
+        Get
+            Return sfdExport.Title
+        End Get
+        Set(ByVal Value As String)
+            sfdExport.Title = Value
+        End Set
+    End Property
+
 
     ''' <summary>
     ''' Exports the document to a non-PNML Petri net format.
@@ -78,16 +90,27 @@ Public Class PNMLNetExporter
         End If
         Dim fileName As String = sfdExport.FileName        ' Replaces previous filename
 
-        ' Only a ".lola" extension is exported. The match is exact, including case; any other
-        ' extension ends in the error message.
+        ' Only the ".cpn" and ".lola" extensions are exported. The match is exact, including case;
+        ' any other extension ends in the error message.
         Select Case IO.Path.GetExtension(fileName)
             Case ".lola"
                 ' Errors from creating or writing the file are shown to the user, not thrown.
                 Try
                     ' Create overwrites an existing file or creates a new one.
-                    exportToLola(sel.Net.Document, New StreamWriter(New FileStream(fileName, FileMode.Create)))
+                    PNML2Lola.IO.ExportToLola(sel.Net.Document, New StreamWriter(New FileStream(fileName, FileMode.Create)))
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, "Failed to export to LoLA format:")
+                End Try
+
+            Case ".cpn"
+                ' The net goes to the stylesheet as PNML text; its output bytes are written as they come.
+                Try
+                    Dim xmlsrc As New System.Text.StringBuilder()
+                    PNMLIO.PNMLIO.Export(sel.Net.Document, XmlStringWriter(xmlsrc))
+                    Dim cpn As BinaryReader = New PNMLUtilities.Xslt2AnyFilter("XSLT\pnml2cpn.xslt").Xml2Any(XmlStringReader(xmlsrc.ToString(), True))
+                    File.WriteAllBytes(fileName, cpn.ReadBytes(CInt(cpn.BaseStream.Length)))
+                Catch ex As Exception
+                    MessageBox.Show(ex.Message, "Failed to export to CPN Tools format:")
                 End Try
 
             Case Else

@@ -3,11 +3,11 @@ Imports PNML
 Namespace Forms
 Public Class PropertyEditorForm
 
-    Public Property SelectedObject() As PNMLObject
+    Public Property SelectedObject() As IPNMLObject
         Get
             Return pe.SelectedObject
         End Get
-        Set(ByVal value As PNMLObject)
+        Set(ByVal value As IPNMLObject)
             pe.SelectedObject = value
             ' Only a non-null object retitles the form; setting Nothing leaves the previous title.
             If value IsNot Nothing Then

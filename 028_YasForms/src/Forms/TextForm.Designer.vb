@@ -11,7 +11,7 @@ Partial Class TextForm
         End If
         MyBase.Dispose(disposing)
     End Sub
-    Private WithEvents ucText As YasForms.UserControls.TextControl
+    Private WithEvents ucText As BaseControls.UserControls.TextControl
 
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
@@ -22,7 +22,7 @@ Partial Class TextForm
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(TextForm))
-        Me.ucText = New YasForms.UserControls.TextControl
+        Me.ucText = New BaseControls.UserControls.TextControl
         Me.SuspendLayout()
         '
         'ucText

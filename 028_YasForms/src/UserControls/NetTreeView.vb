@@ -36,6 +36,25 @@ Public Class NetTreeView
         _treeviewNetChangeObserver = obs
     End Sub
 
+    Private _netSelector As PNMLUtilities.Command
+
+    ''' <summary>
+    ''' The selector is called with the id of the net whose node the user selects.
+    ''' </summary>
+    Public Sub SetNetSelector(ByVal netSelector As PNMLUtilities.Command)
+        _netSelector = netSelector
+    End Sub
+
+    Private _documentConverter As PNML.Collections.PNMLConverter(Of IPNMLNet, PNMLDocument)
+
+    ''' <summary>
+    ''' A node dragged from the tree carries the document the converter makes of its net; without a
+    ''' converter, or when it gives Nothing, nothing is dragged.
+    ''' </summary>
+    Public Sub SetDocumentConverter(ByVal converter As PNML.Collections.PNMLConverter(Of IPNMLNet, PNMLDocument))
+        _documentConverter = converter
+    End Sub
+
     Private Sub treeviewChanged()
         ' The observer is called only when the selected node carries a net.
         If Me._treeviewNetChangeObserver IsNot Nothing AndAlso tvNet.SelectedNode IsNot Nothing AndAlso TypeOf (tvNet.SelectedNode.Tag) Is PNMLNet Then
@@ -61,8 +80,8 @@ Public Class NetTreeView
         End Set
     End Property
 
-    Private Function recAddPages(ByVal net As PNMLNet, ByVal currentNet As PNMLNet) As TreeNode
-        Dim currentTn As New TreeNode(Features.NameToDisplay(net))
+    Private Function recAddPages(ByVal net As IPNMLNet, ByVal currentNet As IPNMLNet) As TreeNode
+        Dim currentTn As New TreeNode(PNMLImaging.Features.NameToDisplay(net))
         ' Empty names show the placeholder, which a rename cannot set.
         If currentTn.Text = "" Then
             currentTn.Text = "(unnamed)"
@@ -84,7 +103,7 @@ Public Class NetTreeView
         End If
         _nodeBeingEdited = Nothing
     End Sub
-    Public Sub SetNet(ByVal net As PNMLNet)
+    Public Sub SetNet(ByVal net As IPNMLNet)
         tvNet.Nodes.Clear()
         ' The root is always the whole document, so every page is shown with the current net
         ' highlighted.
@@ -101,7 +120,7 @@ Public Class NetTreeView
             ' A node whose Tag cannot be read as a net keeps its old text and its children are not
             ' refreshed; the loop carries on with the next node.
             Try
-                node.Text = Features.NameToDisplay(CType(node.Tag, PNMLNet))
+                node.Text = PNMLImaging.Features.NameToDisplay(CType(node.Tag, PNMLNet))
                 redrawSubtrees(node.Nodes)
             Catch ex As Exception
             End Try
@@ -144,6 +163,16 @@ Public Class NetTreeView
         End If
 
         treeviewChanged()
+        If _netSelector IsNot Nothing AndAlso TypeOf (e.Node.Tag) Is IPNMLNet Then
+            _netSelector(CType(e.Node.Tag, IPNMLNet).Id)
+        End If
+    End Sub
+
+    Private Sub tvNet_ItemDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs) Handles tvNet.ItemDrag
+        If _documentConverter Is Nothing Then Exit Sub
+        Dim doc As PNMLDocument = _documentConverter(CType(CType(e.Item, TreeNode).Tag, IPNMLNet))
+        If doc Is Nothing Then Exit Sub
+        DoDragDrop(BririBex.CopyPaste.PNMLDataObject(doc), DragDropEffects.Copy)
     End Sub
 
     Private Sub tvNet_AfterLabelEdit(ByVal sender As System.Object, ByVal e As System.Windows.Forms.NodeLabelEditEventArgs) Handles tvNet.AfterLabelEdit

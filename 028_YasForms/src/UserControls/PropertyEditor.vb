@@ -11,12 +11,12 @@ Public Class PropertyEditor
 
   End Sub
 
-  Public Property SelectedObject() As PNML.PNMLObject
+  Public Property SelectedObject() As PNML.IPNMLObject
     Get
       ' The grid is only set through this property, so the cast holds.
-      Return DirectCast(Me.pg.SelectedObject, PNML.PNMLObject)
+      Return DirectCast(Me.pg.SelectedObject, PNML.IPNMLObject)
     End Get
-    Set(ByVal Value As PNML.PNMLObject)
+    Set(ByVal Value As PNML.IPNMLObject)
       Me.pg.SelectedObject = Value
     End Set
   End Property

@@ -21,8 +21,8 @@ Partial Class RunReporter
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
-        Me.dgReportByCase = New YasForms.AutoResizingDataGrid(Me.components)
-        Me.dgReportAggregated = New YasForms.AutoResizingDataGrid(Me.components)
+        Me.dgReportByCase = New BaseControls.AutoResizingDataGrid(Me.components)
+        Me.dgReportAggregated = New BaseControls.AutoResizingDataGrid(Me.components)
         Me.cbShowCaseList = New System.Windows.Forms.CheckBox
         Me.cbOnlyEmitterToCollector = New System.Windows.Forms.CheckBox
         Me.cbOnlyComplete = New System.Windows.Forms.CheckBox
@@ -35,7 +35,7 @@ Partial Class RunReporter
         Me.splReports2 = New System.Windows.Forms.Splitter
         Me.gbReportByCase = New System.Windows.Forms.GroupBox
         Me.gbReportResources = New System.Windows.Forms.GroupBox
-        Me.dgReportOnResources = New YasForms.AutoResizingDataGrid(Me.components)
+        Me.dgReportOnResources = New BaseControls.AutoResizingDataGrid(Me.components)
         Me.gbReportAggregated = New System.Windows.Forms.GroupBox
         Me.cbAverageTotals = New System.Windows.Forms.CheckBox
         Me.ucCurrentSimulationCounts = New YasForms.UserControls.CurrentSimulationCounts
@@ -290,9 +290,9 @@ Partial Class RunReporter
 
     End Sub
 
-    Private WithEvents dgReportByCase As AutoResizingDataGrid
+    Private WithEvents dgReportByCase As BaseControls.AutoResizingDataGrid
 
-    Private WithEvents dgReportAggregated As AutoResizingDataGrid
+    Private WithEvents dgReportAggregated As BaseControls.AutoResizingDataGrid
 
   Private WithEvents cbOnlyEmitterToCollector As System.Windows.Forms.CheckBox
 
@@ -318,7 +318,7 @@ Partial Class RunReporter
 
     Private WithEvents gbReportResources As System.Windows.Forms.GroupBox
 
-    Private WithEvents dgReportOnResources As AutoResizingDataGrid
+    Private WithEvents dgReportOnResources As BaseControls.AutoResizingDataGrid
 
     Private WithEvents lbWarningNoReport As System.Windows.Forms.Label
 

@@ -100,7 +100,7 @@ Public Class RunReporterTabbed
         End Try
     End Function
 
-    Public ReadOnly Property CanReport() As Boolean Implements PNMLTokenGame.IReporter.CanReport
+    Public ReadOnly Property CanReport() As Boolean
         Get
             Return True
         End Get

@@ -20,7 +20,7 @@ Partial Class SimpleLoggerTableUI
     'Das Bearbeiten mit dem Code-Editor ist nicht möglich.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.dgLog = New YasForms.UserControls.DataGridWithSaving
+        Me.dgLog = New BaseControls.UserControls.DataGridWithSaving
         Me.SuspendLayout()
         '
         'dgLog
@@ -41,7 +41,7 @@ Partial Class SimpleLoggerTableUI
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents dgLog As UserControls.DataGridWithSaving
+    Friend WithEvents dgLog As BaseControls.UserControls.DataGridWithSaving
 
 End Class
 End Namespace

@@ -17,14 +17,14 @@ Partial Class reportTabResources
   'Required by the Windows Form Designer
   Private components As System.ComponentModel.IContainer
 
-  Friend WithEvents dgReportOnResources As DataGridWithSaving
+  Friend WithEvents dgReportOnResources As BaseControls.UserControls.DataGridWithSaving
 
   'NOTE: The following procedure is required by the Windows Form Designer
   'It can be modified using the Windows Form Designer.  
   'Do not modify it using the code editor.
   <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
     Me.components = New System.ComponentModel.Container
-    Me.dgReportOnResources = New DataGridWithSaving
+    Me.dgReportOnResources = New BaseControls.UserControls.DataGridWithSaving
     Me.SuspendLayout()
     '
     'dgReportOnResources

@@ -17,7 +17,7 @@ Partial Class reportTransitionCount
   'Required by the Windows Form Designer
   Private components As System.ComponentModel.IContainer
 
-  Friend WithEvents dg As DataGridWithSaving
+  Friend WithEvents dg As BaseControls.UserControls.DataGridWithSaving
 
   'NOTE: The following procedure is required by the Windows Form Designer
   'It can be modified using the Windows Form Designer.  
@@ -26,7 +26,7 @@ Partial Class reportTransitionCount
     Me.Name = "reportTransitionCount"
     Me.Size = New System.Drawing.Size(440, 368)
     Me.components = New System.ComponentModel.Container
-    Me.dg = New DataGridWithSaving
+    Me.dg = New BaseControls.UserControls.DataGridWithSaving
     Me.SuspendLayout()
     '
     'dgReportOnResources
