@@ -4,7 +4,7 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using System.Data;
 using PNML;
-using YasFormsPlus;
+using YasForms;
 
 namespace Velvonix
 {

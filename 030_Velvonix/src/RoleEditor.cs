@@ -10,9 +10,6 @@ namespace Velvonix {
 	using Drawing;
 	using BririBex;
 
-	using Velvonix.Util;
-	using Velvonix.HLPNG.UserControls;
-
 	/// <summary>
 	/// Applies to any selection and opens a modal dialog on the whole document of the selected net.
 	/// </summary>

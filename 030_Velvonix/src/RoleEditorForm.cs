@@ -255,7 +255,7 @@ namespace Velvonix
 			dtRoles.BeginLoadData();
 			dtRoles.Rows.Clear();
 			DataRow dr;
-			for (IEnumerator ie=subject.Roles.GetEnumerator(); ie.MoveNext();)
+			for (var ie=subject.Roles.GetEnumerator(); ie.MoveNext();)
 			{
 				PNMLRole role = (PNMLRole) ie.Current;
 				dr = dtRoles.NewRow();

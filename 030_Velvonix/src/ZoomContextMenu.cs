@@ -4,7 +4,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
 
-namespace Velvonix
+namespace Velvonix.UserControls
 {
 	/// <summary>
 	/// Summary description for ZoomContextMenu.

@@ -4,7 +4,6 @@ using System.Diagnostics;
 using System.Windows.Forms;
 
 using PNML;
-using PNML.Utilities;
 
 using Velvonix.UserControls;
 

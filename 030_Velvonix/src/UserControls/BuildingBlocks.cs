@@ -5,7 +5,7 @@ namespace Velvonix.UserControls {
 	using System.Windows.Forms;
 
 	using BririBex;
-	using YasFormsPlus;
+	using YasForms;
 	using BririBex.UserControls;
 
 	using PNML;
@@ -18,6 +18,7 @@ namespace Velvonix.UserControls {
 	using PNMLProperties;
 
 	using Velvonix.Globals;
+	using General = Velvonix.Globals.General;
 	/// <summary>
 	/// Summary description for BuildingBlocks.
 	/// </summary>
@@ -124,7 +125,7 @@ namespace Velvonix.UserControls {
 		private PNMLDocument readTemplateDocument(string filename) {
 			string path = PNMLUtilities.Installation.FullPathToInstalledFile(filename);
 			try {
-				return PNMLIO.PNMLIO.ImportFile(path);
+				return global::PNMLIO.PNMLIO.ImportFile(path);
 			} catch(Exception) {/* file doesn't exist or can't be read */}
 			return null;
 		}

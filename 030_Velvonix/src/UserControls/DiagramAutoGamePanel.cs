@@ -4,16 +4,11 @@ using System.Drawing;
 using System.Windows.Forms;
 
 using BririBex.UserControls;
-using BririBex.Dialogs;
 using PNML;
 using PNMLUtilities;
 using PNMLTokenGame;
-using Velvonix.NetTechnologies;
-using Velvonix.Commands;
-using YasFormsPlus.Declarations;
 using Velvonix.Globals;
-using YasFormsPlus.Dialogs;
-using YasFormsPlus.UserControls;
+using YasForms.UserControls;
 using Drawing;
 
 
@@ -51,7 +46,7 @@ namespace Velvonix.UserControls
             this.ucDiagramAutoPlayer.Started += new Velvonix.UserControls.DiagramAutoPlayer.StartedEventHandler(this.ucDiagramAutoPlayer_Started);
             this.ucDiagramAutoPlayer.Stopped += new Velvonix.UserControls.DiagramAutoPlayer.StoppedEventHandler(this.ucDiagramAutoPlayer_Stopped);
             this.ucDiagramAutoPlayer.Load += new System.EventHandler(this.ucDiagramAutoPlayer_Load);
-            this.ucRunReporter = new YasFormsPlus.UserControls.RunReporterWrapper();
+            this.ucRunReporter = new YasForms.UserControls.RunReporterWrapper();
             this.SuspendLayout();
             // 
             // ucDiagramAutoPlayer

@@ -4,7 +4,6 @@ using System.ComponentModel;
 using System.Drawing;
 
 using BririBex.UserControls;
-using BririBex.Dialogs;
 using PNML;
 using PNML.Collections;
 using PNMLUtilities;

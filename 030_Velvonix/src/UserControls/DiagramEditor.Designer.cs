@@ -130,9 +130,9 @@ namespace Velvonix.UserControls
             this.cPnmlCopyPaster = new BririBex.PNMLCopyPaster(this.components);
             this.cPnmlSaver = new BririBex.PNMLSaver(this.components);
             this.cPnmlOpener = new BririBex.PNMLOpener(this.components);
-            this.cPnmlImporter = new YasFormsPlus.PNMLImporter(this.components);
-            this.cPnmlExporter = new YasFormsPlus.PNMLExporter(this.components);
-            this.cPnmlImageExporter = new YasFormsPlus.PNMLImageExporter(this.components);
+            this.cPnmlImporter = new YasForms.PNMLImporter(this.components);
+            this.cPnmlExporter = new YasForms.PNMLNetExporter(this.components);
+            this.cPnmlImageExporter = new YasForms.PNMLImageExporter(this.components);
             this.miSelectSubnettable = new System.Windows.Forms.MenuItem();
             this.SuspendLayout();
             // 
@@ -861,9 +861,9 @@ namespace Velvonix.UserControls
         private System.Windows.Forms.MenuItem miPropertyGridElement;
         private BririBex.PNMLSaver cPnmlSaver;
         private BririBex.PNMLOpener cPnmlOpener;
-        private YasFormsPlus.PNMLImporter cPnmlImporter;
-        private YasFormsPlus.PNMLExporter cPnmlExporter;
-        private YasFormsPlus.PNMLImageExporter cPnmlImageExporter;
+        private YasForms.PNMLImporter cPnmlImporter;
+        private YasForms.PNMLNetExporter cPnmlExporter;
+        private YasForms.PNMLImageExporter cPnmlImageExporter;
         private System.Windows.Forms.MenuItem miRemovePoint;
         private System.Windows.Forms.MenuItem miRemovePoints;
         private System.Windows.Forms.MenuItem miSep2;

@@ -10,7 +10,6 @@ using PNML.Collections;
 using PNMLUtilities;
 using PNMLModifiers;
 
-using PNMLGenerics;
 using Velvonix.Globals;
 using PNMLProperties;
 using PNMLManagers;
@@ -22,8 +21,10 @@ using RectangleHit = Drawing.HitTesting.RectangleHit;
 using PNMLImaging;
 using BririBex;
 
-using YasFormsPlus;
+using YasForms;
 using BririBex.UserControls;
+using General = Velvonix.Globals.General;
+using Utilities = BririBex.Utilities;
 
 namespace Velvonix.UserControls
 {
@@ -250,7 +251,9 @@ namespace Velvonix.UserControls
                 case "undo":
                 case "undo all":
                     return editUndoer.CanUndo;
-                case "redo": return editUndoer.CanRedo;
+                case "redo":
+                case "redo all":
+                    return editUndoer.CanRedo;
 
                 // Any command not listed here is looked up in the net editor, which decides from
                 // the current selection.
@@ -1750,7 +1753,7 @@ namespace Velvonix.UserControls
 
 
 
-        private YasFormsPlus.Forms.PropertyEditorForm _showPropertyGrid_frm = new YasFormsPlus.Forms.PropertyEditorForm();
+        private YasForms.Forms.PropertyEditorForm _showPropertyGrid_frm = new YasForms.Forms.PropertyEditorForm();
         /// <summary>
         /// calls the property grid that allows to change every attribute of a given object
         /// </summary>

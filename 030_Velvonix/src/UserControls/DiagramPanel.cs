@@ -223,7 +223,7 @@ namespace Velvonix.UserControls
 			this.components = new System.ComponentModel.Container();
 			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(DiagramPanel));
 			this.ucDiagramEditor = new Velvonix.UserControls.DiagramEditor();
-			this.ucAutoGameViewSwitch = new Velvonix.UserControls.AutoGameViewSwitch();
+			this.ucAutoGameViewSwitch = new Velvonix.AutoGameViewSwitch();
 			this.ucVelvonixCommandBars = new Velvonix.UserControls.VelvonixCommandBars();
 			this.ucZoomSelector = new Velvonix.UserControls.ZoomSelector();
 			this.cPnmlPrinter = new BririBex.PNMLPrinter(this.components);

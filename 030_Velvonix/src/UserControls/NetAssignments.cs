@@ -5,7 +5,6 @@ namespace Velvonix.UserControls {
 	using System.Windows.Forms;
 
 	using PNML;
-	using PNMLGenerics;
 	using PNMLManagers;
 	using PNMLModifiers;
 	using PNMLUtilities;

@@ -6,13 +6,11 @@ namespace Velvonix.UserControls {
 
 	using BaseControls;
 	using PNML;
-	using PNMLGenerics;
 	using PNMLIO;
 	using PNMLManagers;
 	using PNMLModifiers;
 	using PNMLUtilities;
 	using Drawing;
-	using Velvonix.Modifiers;
 
 	/// <summary>
 	/// command bar for Velvonix, including a dropdown menu

@@ -13,16 +13,16 @@ namespace Velvonix.UserControls
 		private System.Windows.Forms.RadioButton rbEdit;
 		private System.Windows.Forms.RadioButton rbAnimate;
 		private System.Windows.Forms.RadioButton rbSimulate;
-		private YasFormsPlus.UserControls.MaxSimulationCounts ucMaxGameCounts;
+		private YasForms.UserControls.MaxSimulationCounts ucMaxGameCounts;
 		private BuildingBlocks ucBuildingBlocks;
 		private System.Windows.Forms.TabPage tpBuildingBlocks;
 		private System.Windows.Forms.TabControl tcEditing;
 		private System.Windows.Forms.TabPage tpInteractionPatterns;
-		private YasFormsPlus.UserControls.NetTree ucInterPats;
+		private YasForms.UserControls.NetTreeView ucInterPats;
 		private System.Windows.Forms.SplitContainer spcSidePanel;
 		private System.Windows.Forms.GroupBox gbEditing;
 		private readonly InterfaceModeObservable _mo = new InterfaceModeObservable(InterfaceMode.none);
-		private YasFormsPlus.UserControls.NetTree ucNetTree;
+		private YasForms.UserControls.NetTreeView ucNetTree;
 
 		public VelvonixSidePanel()
 		{
@@ -63,9 +63,9 @@ namespace Velvonix.UserControls
             this.tpBuildingBlocks = new System.Windows.Forms.TabPage();
             this.tpInteractionPatterns = new System.Windows.Forms.TabPage();
             this.ucBuildingBlocks = new Velvonix.UserControls.BuildingBlocks();
-            this.ucInterPats = new YasFormsPlus.UserControls.NetTree();
-            this.ucMaxGameCounts = new YasFormsPlus.UserControls.MaxSimulationCounts();
-            this.ucNetTree = new YasFormsPlus.UserControls.NetTree();
+            this.ucInterPats = new YasForms.UserControls.NetTreeView();
+            this.ucMaxGameCounts = new YasForms.UserControls.MaxSimulationCounts();
+            this.ucNetTree = new YasForms.UserControls.NetTreeView();
             this.gbMode.SuspendLayout();
             this.spcSidePanel.Panel1.SuspendLayout();
             this.spcSidePanel.Panel2.SuspendLayout();
@@ -294,7 +294,7 @@ namespace Velvonix.UserControls
 				// succeeds, so a failed load leaves the old name and the old net in place.
 				if (_interactionPatternsFilename==value) return;
 				try {
-					PNML.PNMLDocument pD = PNMLIO.PNMLIO.ImportFile(value);
+					PNML.PNMLDocument pD = PNMLIO.PNMLIO.ImportFile(PNMLUtilities.Installation.FullPathToInstalledFile(value));
 					ucInterPats.SetNet(implementInterPats(pD));
 					_interactionPatternsFilename = value;
 				} catch (Exception exc) { 
