@@ -415,6 +415,11 @@ namespace Velvonix
             rbTasksInCurrentNet.Enabled = true;
             rbAllTasks.Enabled = true;
             updateTable();
+            // Binding again makes the grid take up the role columns and rows just built (Mono's grid
+            // keeps the shape it had when bound and fails when it first edits a cell).
+            object shown = dgAssignRoles.DataSource;
+            dgAssignRoles.DataSource = null;
+            dgAssignRoles.DataSource = shown;
         }
 
         private void btnOK_Click(object sender, System.EventArgs e)
