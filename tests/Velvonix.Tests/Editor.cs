@@ -160,7 +160,7 @@ namespace Velvonix.Tests
             var timer = new System.Windows.Forms.Timer { Interval = 100 };
             timer.Tick += (s, e) =>
             {
-                var f = Application.OpenForms.OfType<T>().FirstOrDefault(x => !(x is MainForm));
+                var f = Application.OpenForms.OfType<T>().FirstOrDefault(x => !(x is MainForm) && x.Visible);
                 if (f == null || !f.Visible) return;
                 timer.Stop();
                 try { answer(f); } catch (Exception x) { error = x; f.Close(); }
