@@ -1,0 +1,84 @@
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using PNML;
+using Velvonix.UserControls;
+using Xunit;
+
+namespace Velvonix.Tests
+{
+    /// <summary>The manual run as the side panel and the Options menu set it up.</summary>
+    [Collection("editor")]
+    public class TokenGameTests
+    {
+        readonly Editor _editor;
+        public TokenGameTests(Editor editor) { _editor = editor; }
+
+        [Fact]
+        public void ATimelessManualRunFiresATimedTransitionAndStepsBackAndForward()
+        {
+            _editor.WithNet((main, panel, editor) =>
+            {
+                Menus.Open(panel, "p1*>t t>p2");
+                Menus.Choose(editor, Menus.Node(editor, "t"), "timed");
+                var timeless = (MenuItem)typeof(MainForm).GetField("miInteractiveTokenGameIsTimeless", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(main);
+                bool was = timeless.Checked;
+                if (!was) timeless.PerformClick();
+                var side = Editor.All(main).OfType<VelvonixSidePanel>().Single();
+                try
+                {
+                    side.Mode.SetValue(InterfaceMode.handGaming);
+                    var player = Editor.All(panel).OfType<BririBex.UserControls.DiagramManualPlayer>().Single();
+                    Assert.False(((PNMLTransition)Menus.Node(player, "t")).IsTimed);
+                    Menus.Mouse(player, "OnMouseDown", Menus.At(Menus.Node(player, "t")), MouseButtons.Left, 1);
+                    System.Func<int> p2 = () => ((PNMLPlace)Menus.Node(player, "p2")).Marking.Count;
+                    Assert.Equal(1, p2());
+                    panel.Apply("undo");
+                    Assert.Equal(0, p2());
+                    Assert.True(panel.Applies("redo"));
+                    panel.Apply("redo");
+                    Assert.Equal(1, p2());
+                }
+                finally
+                {
+                    side.Mode.SetValue(InterfaceMode.editing);
+                    if (!was) timeless.PerformClick();
+                }
+            });
+        }
+    
+        [Fact]
+        public void AFixedStartOfAGeneratorRunsUntilStoppedAndShowsItsReport()
+        {
+            _editor.WithNet((main, panel, editor) =>
+            {
+                Menus.Open(panel, "t>p1");
+                var side = Editor.All(main).OfType<VelvonixSidePanel>().Single();
+                try
+                {
+                    side.Mode.SetValue(InterfaceMode.autoGaming);
+                    Assert.True(panel.Applies("StartFixed"));
+                    panel.Apply("StartFixed");
+                    for (int i = 0; i < 10; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(50); }
+                    Assert.True(panel.Applies("Stop"));
+                    panel.Apply("Stop");
+                    for (int i = 0; i < 100 && panel.Applies("Stop"); i++) { Application.DoEvents(); System.Threading.Thread.Sleep(50); }
+                    Assert.False(panel.Applies("Stop"));
+                    // a fixed run is resumed as a fixed run only
+                    Assert.True(panel.Applies("StartFixed"));
+                    Assert.False(panel.Applies("Start"));
+                    var run = Editor.All(panel).OfType<DiagramAutoPlayer>().Single();
+                    Assert.True(((PNMLPlace)Menus.Node(run, "p1")).Marking.Count > 0);
+
+                    Editor.All(panel).OfType<AutoGameViewSwitch>().Single().ViewingReport = true;
+                    Assert.True(Editor.All(panel).OfType<DiagramAutoGamePanel>().Single().Reporting);
+                    Editor.All(panel).OfType<AutoGameViewSwitch>().Single().ViewingReport = false;
+                }
+                finally
+                {
+                    side.Mode.SetValue(InterfaceMode.editing);
+                }
+            });
+        }
+    }
+}
