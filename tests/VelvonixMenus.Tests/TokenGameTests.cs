@@ -48,6 +48,100 @@ namespace Velvonix.Tests
         }
     
         [Fact]
+        public void AManualRunIsFifoUnlessTheOptionSaysNonFifo()
+        {
+            _editor.WithNet((main, panel, editor) =>
+            {
+                // a case in p1 is older than the next case of the emitter e
+                Menus.Open(panel, "e>p1 p1>a");
+                Menus.Choose(editor, Menus.Node(editor, "p1"), "case sensitive");
+                var nonFifo = (MenuItem)typeof(MainForm).GetField("miInteractiveTokenGameIsNonFifo", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(main);
+                bool was = nonFifo.Checked;
+                if (was) nonFifo.PerformClick();
+                var side = Editor.All(main).OfType<VelvonixSidePanel>().Single();
+                try
+                {
+                    side.Mode.SetValue(InterfaceMode.handGaming);
+                    var player = Editor.All(panel).OfType<BririBex.UserControls.DiagramManualPlayer>().Single();
+                    System.Func<int> p1 = () => ((PNMLPlace)Menus.Node(player, "p1")).Marking.Count;
+                    System.Action fireE = () => Menus.Mouse(player, "OnMouseDown", Menus.At(Menus.Node(player, "e")), MouseButtons.Left, 1);
+                    fireE();
+                    fireE();
+                    Assert.Equal(1, p1());
+                    nonFifo.PerformClick();
+                    Assert.True(nonFifo.Checked);
+                    fireE();
+                    Assert.Equal(2, p1());
+                }
+                finally
+                {
+                    side.Mode.SetValue(InterfaceMode.editing);
+                    if (nonFifo.Checked != was) nonFifo.PerformClick();
+                }
+            });
+        }
+
+        [Fact]
+        public void AManualRunFiresATaskPickedFromItsRolesList()
+        {
+            _editor.WithNet((main, panel, editor) =>
+            {
+                var doc = new PNMLDocument();
+                var t = (PNMLTransition)Menus.Build(doc, "p1*>t t>p2")["t"];
+                var clerk = new PNMLRole("clerk", doc, "r1");
+                clerk.AddActor("ann");
+                t.AddRole(clerk);
+                Menus.Open(panel, doc);
+                var side = Editor.All(main).OfType<VelvonixSidePanel>().Single();
+                try
+                {
+                    side.Mode.SetValue(InterfaceMode.handGaming);
+                    var player = Editor.All(panel).OfType<BririBex.UserControls.DiagramManualPlayer>().Single();
+                    var box = Editor.All(panel).OfType<BririBex.UserControls.RoleFire>().Single(b => b.Visible);
+                    Assert.Equal("clerk", Editor.All(box).OfType<GroupBox>().Single().Text);
+                    var tasks = Editor.All(box).OfType<ListBox>().Single();
+                    Assert.Single(tasks.Items);
+                    tasks.SelectedIndex = 0;
+                    Assert.Equal(0, ((PNMLPlace)Menus.Node(player, "p1")).Marking.Count);
+                    Assert.Equal(1, ((PNMLPlace)Menus.Node(player, "p2")).Marking.Count);
+                }
+                finally
+                {
+                    side.Mode.SetValue(InterfaceMode.editing);
+                }
+            });
+        }
+
+        [Fact]
+        public void AnAutomaticRunOfAnEmitterStopsByItselfAtTheSidePanelsLimitOfGeneratedCases()
+        {
+            _editor.WithNet((main, panel, editor) =>
+            {
+                // only cased tokens of an emitter (an output place that is case sensitive) are generated cases
+                Menus.Open(panel, "t>p1");
+                Menus.Choose(editor, Menus.Node(editor, "p1"), "case sensitive");
+                var side = Editor.All(main).OfType<VelvonixSidePanel>().Single();
+                side.MaxNrCasesGenerated.Value = 3;
+                side.MaxNrCasesGenerated.IsDefined = true;
+                try
+                {
+                    side.Mode.SetValue(InterfaceMode.autoGaming);
+                    panel.Apply("Start");
+                    for (int i = 0; i < 100 && panel.Applies("Stop"); i++) { Application.DoEvents(); System.Threading.Thread.Sleep(50); }
+                    Assert.False(panel.Applies("Stop"));
+                    var run = Editor.All(panel).OfType<DiagramAutoPlayer>().Single();
+                    Assert.Equal(3, ((PNMLPlace)Menus.Node(run, "p1")).Marking.Count);
+                    Assert.False(panel.Applies("Start"));
+                }
+                finally
+                {
+                    side.Mode.SetValue(InterfaceMode.editing);
+                    side.MaxNrCasesGenerated.IsDefined = false;
+                }
+            });
+        }
+
+        [Fact]
         public void AFixedStartOfAGeneratorRunsUntilStoppedAndShowsItsReport()
         {
             _editor.WithNet((main, panel, editor) =>
