@@ -97,6 +97,48 @@ namespace Velvonix.Tests
         }
 
         [Fact]
+        public void InjectATWorkflowOnTheTransitionUnderThePointer()
+        {
+            _editor.WithNet((main, panel, editor) =>
+            {
+                Menus.Open(panel, "p1>tx tx>p2 ts>pu pu>te");
+                Menus.Select(editor, "ts", "pu", "te");
+                Menus.ChooseOn(editor, Menus.Node(editor, "tx"), "inject t-workflow");
+                Assert.Equal("p1>ts pu>te te>p2 ts>pu", Menus.Arcs(Menus.Net(editor)));
+            });
+        }
+
+        [Fact]
+        public void InteractionPatternSpecsBecomeImplementations()
+        {
+            _editor.WithNet((main, panel, editor) =>
+            {
+                // blocks b100 and b300 each hold a transition sharing place s and with a private place
+                var doc = new PNMLDocument();
+                var size = new System.Drawing.Size(20, 20);
+                var s = new PNMLPlace(false, false, new System.Drawing.Point(200, 100), size, doc) { Name = "s" };
+                foreach (var x in new[] { 100, 300 })
+                {
+                    new PNMLBlock(new System.Drawing.Point(x, 100), new System.Drawing.Size(60, 60), doc) { Name = "b" + x };
+                    var t = new PNMLTransition(false, new System.Drawing.Point(x, 100), size, doc);
+                    Connecting.Connect(s, t);
+                    Connecting.Connect(t, new PNMLPlace(false, false, new System.Drawing.Point(x, 200), size, doc) { Name = "q" + x });
+                }
+                Menus.Open(panel, doc);
+                panel.Apply("select all");
+                Menus.ChooseOn(editor, Menus.Node(editor, "s"), "interaction patterns", "select specs blocks and interface places");
+                Assert.True(Menus.Selection(editor).Transitions.IsEmpty);
+                Assert.Equal(3, Menus.Selection(editor).Places.Count);
+                panel.Apply("select all");
+                Menus.ChooseOn(editor, Menus.Node(editor, "s"), "interaction patterns", "specs -> implementations");
+                var net = Menus.Net(editor).ContentAsSelection;
+                Assert.Equal(2, net.Pages.Count);
+                Assert.Equal(1, net.Ports.Count);
+                Assert.Null(Menus.Node(editor, "s"));
+            });
+        }
+
+        [Fact]
         public void SubnetsAndInterfacesAreMadeAndUndone()
         {
             _editor.WithNet((main, panel, editor) =>
