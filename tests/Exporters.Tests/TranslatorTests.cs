@@ -1,6 +1,7 @@
 using System.IO;
 using System.Linq;
 using PNML;
+using PNML.Tests;
 using Xunit;
 
 namespace Exporters.Tests
