@@ -18,7 +18,7 @@ namespace PNMLTransformation
 
     public abstract class PNMLDocumentTransformedByElement : PNMLDocumentTransformed
     {
-        protected abstract void AddForElement(PNML.PNMLNetElement elem, PNML.PNMLNet result);
+        protected abstract void AddForElement(PNML.PNMLElement elem, PNML.PNMLNet result);
 
         public PNMLDocumentTransformedByElement(PNML.PNMLDocument doc) : base(doc)
         {
@@ -28,7 +28,7 @@ namespace PNMLTransformation
 
         protected void AddForNet(PNML.PNMLNet net, PNML.PNMLNet result)
         {
-            foreach (PNML.PNMLNetElement elem in net.NodesThenArcsWithVirtual)
+            foreach (PNML.PNMLElement elem in net.ContentAsSelection.NodesThenArcsWithVirtual)
             {
                 this.AddForElement(elem, result);
             }
