@@ -19,7 +19,7 @@ namespace PNMLTokenGame {
 		protected class PNMLCaseReport {
 			private readonly PNMLCase _case;
 
-			private int _firstSeqNr;
+			private int _firstSeqNr = int.MaxValue;
 			private int _lastSeqNr;
 
 			private PNMLTransition _firstTrans;

@@ -18,9 +18,8 @@ namespace PNMLTokenGame
 		}
 
 		/// <summary>
-		/// Builds a per-place weighted set of output transitions once, on first call, then picks
-		/// one at random by weight. A place missing from the table causes a cast of null and a
-		/// NullReferenceException.
+		/// Builds a per-place weighted set of output transitions for every place of the net once,
+		/// on first call, then picks one at random by weight.
 		/// </summary>
 		PNMLTransition anyOutput(PNMLPlace place)
 		{
@@ -31,7 +30,7 @@ namespace PNMLTokenGame
 				PNMLWeightedSet<PNMLTransition> thisPPost;
 				{
 					{
-						foreach (PNMLPlace q in Game.PlaceMarking)
+						foreach (PNMLPlace q in place.Document.AllPlaces())
 						{
 							p = q;
 							thisPPost = new PNMLWeightedSet<PNMLTransition>();

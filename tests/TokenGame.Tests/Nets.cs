@@ -36,6 +36,22 @@ namespace TokenGame.Tests
             return doc;
         }
 
+        /// <summary>emitter order -> ready -> pick -> picked -> collector pack -> shipped (uncased): one case walks through</summary>
+        internal static PNMLDocument StateMachine()
+        {
+            var doc = new PNMLDocument();
+            var ready = Place(doc, "ready", true, 100);
+            var picked = Place(doc, "picked", true, 200);
+            Connecting.Connect(Trans(doc, "order", 1, 50), ready);
+            var pick = Trans(doc, "pick", 0, 150);
+            Connecting.Connect(ready, pick);
+            Connecting.Connect(pick, picked);
+            var pack = Trans(doc, "pack", 0, 250);
+            Connecting.Connect(picked, pack);
+            Connecting.Connect(pack, Place(doc, "shipped", false, 300));
+            return doc;
+        }
+
         internal static string Write(PNMLDocument doc)
         {
             var text = new StringBuilder();

@@ -112,6 +112,9 @@ namespace TokenGame.Tests
             Assert.Equal(22, num(sum["work time"]));
             Assert.Equal(2, num(avg["work time"]));
             Assert.Equal(num(sum["cycle time"]) / 11, num(avg["cycle time"]), 6);
+            // The group starts with its first case, on every run.
+            Assert.Equal(0, num(sum["start time"]));
+            Assert.Equal(0, num(avg["start time"]));
         }
 
         [Fact]
@@ -123,12 +126,14 @@ namespace TokenGame.Tests
         }
 
         [Fact]
-        public void StateMachineWalksOneToken()
+        public void StateMachineWalksEachCaseToTheCollector()
         {
-            // One token from the first marked place; t's job is timed, so the walk ends there.
-            var cases = rows(Run("/sm /c=10 ./net.pnml").Item1, "cases");
-            Assert.Equal("1", cases.Single()["case"]);
-            Assert.EndsWith(" t", cases.Single()["to"]);
+            File.WriteAllText(Path.Combine(dir, "sm.pnml"), Nets.Write(Nets.StateMachine()));
+            var run = Run("/sm /c=3 ./sm.pnml");
+            Assert.Equal("", run.Item2);
+            var done = rows(run.Item1, "cases").Single();
+            Assert.Equal("yes", done["completed?"]);
+            Assert.EndsWith(" pack", done["to"]);
         }
 
         [Fact]
