@@ -45,31 +45,38 @@ namespace Velvonix.Tests
         }
 
         [Fact]
-        public void ABuildingBlockDraggedFromTheSidePanelIsDroppedWhereTheMouseIs()
+        public void EachBuildingBlockDraggedFromTheSidePanelIsDroppedWhereTheMouseIs()
         {
             WithNet((main, panel, editor) =>
             {
                 var stencil = Editor.All(main).OfType<BririBex.UserControls.DiagramStencilViewer>().Single();
-                var place = Canvas.List(stencil.SelectionCopy().Net.ContentAsSelection).OfType<PNMLPlace>().First();
-                Canvas.Click(stencil, place.Center.X, place.Center.Y);
-                var block = stencil.SelectionCopy().AsDocument;
-                Assert.Equal(1, block.place.Count);
-                block.Center = place.Center;
-                block.ShiftOriginsToCenter();
-                var data = BririBex.CopyPaste.PNMLDataObject(block);
-
-                Action<string, Point> send = (handler, at) =>
+                // A place, a transition, a block and a comment.
+                var x = 0;
+                foreach (var item in Canvas.List(stencil.SelectionCopy().Net.ContentAsSelection.Nodes))
                 {
-                    var screen = editor.PointToScreen(at);
-                    typeof(Control).GetMethod(handler, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(editor,
-                        new object[] { new DragEventArgs(data, 0, screen.X, screen.Y, DragDropEffects.Copy, DragDropEffects.Copy) });
-                };
-                send("OnDragEnter", Canvas.Screen(editor, 100, 150));
-                send("OnDragOver", Canvas.Screen(editor, 100, 180));
-                send("OnDragDrop", Canvas.Screen(editor, 100, 180));
-                Assert.Equal(3, Canvas.Count<PNMLPlace>(editor));
-                var dropped = Canvas.List(editor.SelectionCopy().Nodes).OfType<PNMLPlace>().Single();
-                Assert.InRange(dropped.Center.Y, 170, 190);
+                    x += 80;
+                    Canvas.Click(stencil, item.Center.X, item.Center.Y);
+                    var block = stencil.SelectionCopy().AsDocument;
+                    Assert.Equal(item.GetType(), Canvas.List(block.ContentAsSelection.Nodes).Single().GetType());
+                    block.Center = item.Center;
+                    block.ShiftOriginsToCenter();
+                    var data = BririBex.CopyPaste.PNMLDataObject(block);
+
+                    Action<string, Point> send = (handler, at) =>
+                    {
+                        var screen = editor.PointToScreen(at);
+                        typeof(Control).GetMethod(handler, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(editor,
+                            new object[] { new DragEventArgs(data, 0, screen.X, screen.Y, DragDropEffects.Copy, DragDropEffects.Copy) });
+                    };
+                    var before = Canvas.List(editor.SelectionCopy().Net.ContentAsSelection.Nodes).Count(n => n.GetType() == item.GetType());
+                    send("OnDragEnter", Canvas.Screen(editor, x, 150));
+                    send("OnDragOver", Canvas.Screen(editor, x, 180));
+                    send("OnDragDrop", Canvas.Screen(editor, x, 180));
+                    Assert.Equal(before + 1, Canvas.List(editor.SelectionCopy().Net.ContentAsSelection.Nodes).Count(n => n.GetType() == item.GetType()));
+                    var dropped = Canvas.List(editor.SelectionCopy().Nodes).Single();
+                    Assert.Equal(item.GetType(), dropped.GetType());
+                    Assert.InRange(dropped.Center.Y, 170, 190);
+                }
             });
         }
 

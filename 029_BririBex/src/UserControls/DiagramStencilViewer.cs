@@ -64,8 +64,10 @@ namespace BririBex.UserControls
             base.OnMouseDown(e);
             Selection.Clear();
             // Uses the down point that the base handler has just set, so base.OnMouseDown must run
-            // first; a click away from every node leaves the selection empty.
+            // first. NearestNode skips hollow nodes, so a block is picked where its box is pressed.
             PNMLNode clickedNode = EditState.Net.ContentAsSelection.NearestNode(base.pnmlMouseDownPoint);
+            foreach (PNMLNode node in EditState.Net.ContentAsSelection.Nodes)
+                if (node is IPNMLHollow && node.Bounds.Contains(base.pnmlMouseDownPoint)) clickedNode = node;
             if (clickedNode != null)
             {
                 // The whole weakly connected group is selected, so a drag carries the clicked node
