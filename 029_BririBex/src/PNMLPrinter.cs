@@ -219,7 +219,9 @@ namespace BririBex
 
             try {
                 // Errors from the preview dialog are swallowed so a failed preview leaves the
-                // application running.
+                // application running. Mono's preview keeps a controller with a status dialog
+                // (a print's) and leaves its own behind: each use sets the one it needs.
+                prDoc.PrintController = new PreviewPrintController();
                 prPreviewDialog.ShowDialog();
             } catch (Exception) { 
             }
@@ -250,6 +252,7 @@ namespace BririBex
                 try
                 {
                     // following line sends output to the printer ...
+                    prDoc.PrintController = new StandardPrintController();
                     prDialog.Document.Print();
                     break;
                 }

@@ -57,39 +57,44 @@ namespace Velvonix.Tests
             });
         }
             [Fact]
-        public void PrintLandsAsPdfAndPreviewAndPageSetupShowThePage()
+        public void PrintLandsAsPdfWithTheNamesAndPreviewShowsThePageWhateverCameBefore()
         {
             var pdfs = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "PDF");
             Func<int> count = () => Directory.Exists(pdfs) ? Directory.GetFiles(pdfs, "*.pdf").Length : 0;
-            int before = count();
             _editor.WithNet((main, panel, editor) =>
             {
-                var printer = typeof(DiagramPanel).GetField("cPnmlPrinter", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(panel);
-                var doc = (System.Drawing.Printing.PrintDocument)printer.GetType().GetField("prDoc", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(printer);
-                int pages = 0;
-                doc.PrintPage += (s, e) => pages++;
-                Editor.Clicking(Item(main, "File", "&Print ...").PerformClick, "OK");
-                Assert.Equal(1, pages);
-                for (int i = 0; i < 60 && count() == before; i++) System.Threading.Thread.Sleep(500);
-                Assert.True(count() > before);
-                Editor.Answering<PrintPreviewDialog>(Item(main, "File", "Print pre&view").PerformClick, f =>
+                // Prints from the menu and waits for the PDF; returns its text.
+                Func<string> print = () =>
                 {
-                    for (int i = 0; i < 50 && pages < 2; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(100); }
-                    f.Close();
-                });
-                Assert.Equal(2, pages);
-
-                // The preview's page, as drawn in each diagram technique.
+                    int before = count();
+                    Editor.Clicking(Item(main, "File", "&Print ...").PerformClick, "OK");
+                    for (int i = 0; i < 60 && count() == before; i++) System.Threading.Thread.Sleep(500);
+                    Assert.True(count() > before);
+                    System.Threading.Thread.Sleep(500);
+                    var newest = Directory.GetFiles(pdfs, "*.pdf").OrderBy(File.GetLastWriteTimeUtc).Last();
+                    var text = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("pdftotext", "\"" + newest + "\" -")
+                        { UseShellExecute = false, RedirectStandardOutput = true });
+                    return text.StandardOutput.ReadToEnd();
+                };
+                // The page that the preview dialog shows.
                 Func<Bitmap> page = () =>
                 {
-                    Editor.Answering<PrintPreviewDialog>(() => panel.Apply("print preview"), f => f.Close());
-                    var preview = new System.Drawing.Printing.PreviewPrintController();
-                    doc.PrintController = preview;
-                    doc.Print();
-                    doc.PrintController = null;
-                    return new Bitmap(preview.GetPreviewPageInfo()[0].Image);
+                    Bitmap shown = null;
+                    Editor.Answering<PrintPreviewDialog>(() => panel.Apply("print preview"), f =>
+                    {
+                        var infos = typeof(PrintPreviewControl).GetField("page_infos", BindingFlags.NonPublic | BindingFlags.Instance);
+                        for (int i = 0; i < 50 && infos.GetValue(f.PrintPreviewControl) == null; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(100); }
+                        shown = new Bitmap(((System.Drawing.Printing.PreviewPageInfo[])infos.GetValue(f.PrintPreviewControl))[0].Image);
+                        f.Close();
+                    });
+                    return shown;
                 };
+                Assert.Equal(new[] { "p1", "p2", "t" }, print().Split().Where(w => w != "").OrderBy(w => w));
+                int printed = count();
                 var net = page();
+                Assert.Contains("p1", print());
+                System.Threading.Thread.Sleep(2000);
+                Assert.Equal(printed + 1, count());
                 var technique = Item(main, "View", "Diagram technique ...").MenuItems.Cast<MenuItem>().ToList();
                 technique.Single(m => m.Text == "UML Activity Diagram").PerformClick();
                 var uml = page();
