@@ -1831,7 +1831,7 @@ namespace PNMLUtilities
 		{
 			ICollection<Assembly> rval = new List<Assembly>();
 			// GetEntryAssembly is the starting process's executable, so only it and the assemblies
-			// it references directly are counted.
+			// it references directly from its own folder (the product's, not the framework's) are counted.
 			Assembly thisAssembly = Assembly.GetEntryAssembly();
 			rval.Add(thisAssembly);
 			foreach (AssemblyName thisAsems in thisAssembly.GetReferencedAssemblies())
@@ -1839,7 +1839,8 @@ namespace PNMLUtilities
 				try
 				{
 					var thatAssem = Assembly.Load(thisAsems);
-					rval.Add(thatAssem);
+					if (Path.GetDirectoryName(thatAssem.Location) == Path.GetDirectoryName(thisAssembly.Location))
+						rval.Add(thatAssem);
 				}
 				catch (ReflectionTypeLoadException e)
 				{

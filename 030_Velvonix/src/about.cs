@@ -135,10 +135,10 @@ namespace Velvonix {
             // about
             // 
             this.AcceptButton = this.btOK;
-            this.AutoScaleBaseSize = new System.Drawing.Size(5, 13);
+            this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
+            this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
             this.CancelButton = this.btOK;
             this.ClientSize = new System.Drawing.Size(282, 175);
-            this.ControlBox = false;
             this.Controls.Add(this.lbBpmnCopyright);
             this.Controls.Add(this.lbEpsCopyright);
             this.Controls.Add(this.pbVelvonixLogo);
@@ -161,6 +161,8 @@ namespace Velvonix {
             ((System.ComponentModel.ISupportInitialize)(this.pbVelvonixLogo)).EndInit();
             this.ResumeLayout(false);
             this.PerformLayout();
+            // Last: set before the controls, Mono takes the caption's height off the client area and cuts OK.
+            this.ControlBox = false;
         }
         /// <summary>
         /// Replaces the designer placeholder with the installed build text each time the dialog

@@ -14,7 +14,7 @@ namespace Pnml2Any.Tests
     public class Pnml2AnyTests
     {
         /// <summary>p1 (1 token) -> t1 -> p2 -> t2 -> p3</summary>
-        const string Net = @"<pnml><net id='n1'>
+        const string Net = @"<pnml><net id='n1'><name><text>flow</text></name>
   <place id='p1'><name><text>start</text></name><graphics><position x='40' y='40'/></graphics><initialMarking><text>1</text></initialMarking></place>
   <transition id='t1'><graphics><position x='100' y='40'/></graphics></transition>
   <place id='p2'><graphics><position x='160' y='40'/></graphics></place>
@@ -62,6 +62,7 @@ namespace Pnml2Any.Tests
         public void PnmlIsTheDefaultAndRoundTrips()
         {
             var back = PNMLIO.PNMLIO.Import(PNMLIO.PNMLIO.XmlStringReader(Text("./net.pnml").TrimStart('\uFEFF'), true));
+            Assert.Equal("flow", back.Name);
             var places = new System.Collections.Generic.List<PNMLPlace>();
             foreach (PNMLPlace p in back.place)
                 places.Add(p);

@@ -12,9 +12,10 @@ using Xunit;
 namespace Velvonix.Tests
 {
     /// <summary>
-    /// One running editor for all tests of the collection, as in one session: the program's Main
-    /// runs on its own thread, the startup dialogs (splash, tips, the warning about the test
-    /// host's own arguments) are closed as they come, and each test runs on the editor's thread.
+    /// One running editor for all tests of the collection, as in one session: the program's exe
+    /// runs on its own thread (in a fresh domain it is then the entry assembly, as when started),
+    /// the startup dialogs (splash, tips, the warning about the test host's own arguments) are
+    /// closed as they come, and each test runs on the editor's thread.
     /// </summary>
     public sealed class Editor : IDisposable
     {
@@ -39,7 +40,7 @@ namespace Velvonix.Tests
                     ready.Set();
                 };
                 timer.Start();
-                MainContainer.Main();
+                AppDomain.CurrentDomain.ExecuteAssembly(typeof(MainForm).Assembly.Location);
             });
             _ui.SetApartmentState(ApartmentState.STA);
             _ui.Start();

@@ -43,7 +43,7 @@ namespace Velvonix.Tests
         }
 
         [Fact]
-        public void NetPropertiesDialogRenamesTheNetOnOkOnly()
+        public void NetPropertiesDialogRenamesTheNetOnOkOnlyAndTheNameIsSavedAndOpened()
         {
             _editor.WithNet((main, panel, editor) =>
             {
@@ -59,6 +59,12 @@ namespace Velvonix.Tests
                 Editor.Answering<netProperties>(doubleClickOnCanvas, f => answer(f, "not this", "Cancel"));
                 Assert.Equal("", editor.SelectionCopy().Net.Name);
                 Editor.Answering<netProperties>(doubleClickOnCanvas, f => answer(f, "renamed", "OK"));
+                Assert.Equal("renamed", editor.SelectionCopy().Net.Name);
+                var saved = Editor.Temp("named.pnml");
+                Editor.Answering(() => panel.Apply("save"), saved);
+                panel.Apply("new");
+                panel.SetNextFileToOpen(saved);
+                panel.Apply("reopen");
                 Assert.Equal("renamed", editor.SelectionCopy().Net.Name);
             });
         }

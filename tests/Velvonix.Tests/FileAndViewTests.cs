@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using PNML;
 using Velvonix.Registry;
@@ -37,6 +38,35 @@ namespace Velvonix.Tests
                 panel.SetNextFileToOpen(saved);
                 panel.Apply("reopen");
                 Assert.Equal(new[] { "p1", "p2" }, Editor.Places(editor));
+            });
+        }
+
+        [Fact]
+        public void TwoPagesAreSavedAsTwoNetsAndOpenAgainAsTwoPages()
+        {
+            var saved = Editor.Temp("pages.pnml");
+            _editor.WithNet((main, panel, editor) =>
+            {
+                var file = main.Menu.MenuItems.Cast<MenuItem>().Single(m => m.Text == "File");
+                Func<List<MenuItem>> multi = () =>
+                {
+                    typeof(MenuItem).GetMethod("OnPopup", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(file, new object[] { EventArgs.Empty });
+                    return file.MenuItems.Cast<MenuItem>().Where(m => m.Text.StartsWith("Save (as multiple nets)")).ToList();
+                };
+                panel.Apply("select all");
+                panel.Apply("change to subnet");
+                Assert.Equal(new[] { false, false }, multi().Select(m => m.Visible));
+                panel.Apply("select all");
+                panel.Apply("copy");
+                panel.Apply("paste");
+                Assert.Equal(new[] { true, true }, multi().Select(m => m.Visible));
+                Editor.Answering(() => multi()[1].PerformClick(), saved);
+                Assert.Equal(2, Regex.Matches(File.ReadAllText(saved), "<net ").Count);
+                panel.Apply("new");
+                panel.SetNextFileToOpen(saved);
+                panel.Apply("reopen");
+                Assert.Equal(2, editor.SelectionCopy().Net.Document.page.Count);
+                Assert.Equal(new[] { "p1", "p1", "p2", "p2" }, Editor.Places(editor));
             });
         }
 
@@ -187,6 +217,29 @@ namespace Velvonix.Tests
                 Assert.Equal(new[] { "about", "TipsForm" }, shown);
                 Assert.False(help.Single(m => m.Text == "User guide ...").Enabled);
             });
+        }
+
+        /// <summary>
+        /// Help > About of an editor in a domain of its own, where its exe is the entry assembly as
+        /// when it is started: the product's version and build, and the date of the build.
+        /// </summary>
+        [Fact]
+        public void AboutShowsTheProductsVersionAndBuildDate()
+        {
+            var exe = typeof(MainForm).Assembly.Location;
+            var domain = AppDomain.CreateDomain("about", null, new AppDomainSetup { ApplicationBase = Path.GetDirectoryName(exe) });
+            domain.DoCallBack(() =>
+            {
+                var editor = new Editor();
+                editor.Run(main => Editor.Answering<about>(
+                    () => main.Menu.MenuItems.Cast<MenuItem>().Single(m => m.Text == "Help").MenuItems.Cast<MenuItem>().Single(m => m.Text == "About ...").PerformClick(),
+                    f => { AppDomain.CurrentDomain.SetData("shown", Editor.All(f).Single(c => c.Name == "lblVersion").Text); f.Close(); }));
+                editor.Dispose();
+            });
+            var shown = (string)domain.GetData("shown");
+            AppDomain.Unload(domain);
+            Assert.Equal("Version: 2.1r4075" + Environment.NewLine + "Build: 2.1.4075.0" + Environment.NewLine
+                + "Built on: " + File.GetLastWriteTime(exe).ToString("d"), shown);
         }
     }
 }

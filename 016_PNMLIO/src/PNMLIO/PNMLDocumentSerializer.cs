@@ -346,8 +346,10 @@ namespace PNMLIO
 				// Let .epnml 2.0 have pnml 1.0 grandmother behaviour:
 				if ( (docNode.SelectNodes("page").Count == 1) 
 					&& (docNode.SelectNodes("place|transition|referencePlace|referenceTransition|arc").Count == 0) )
-        // Document consists of a net.
+        { // Document consists of a net: its members lie in the page, its name and description on the net.
 				processNetContent(docNode.SelectSingleNode("page[1]"), doc, extSerializer);
+				doc.Name = pnmlAttributeValue(docNode, "name", false);
+				doc.Description = pnmlAttributeValue(docNode, "description", false); }
       else
         // Document consists of many net definitions, parse each one in the context of the document.
 				processNetContent(docNode, doc, extSerializer);

@@ -218,6 +218,11 @@ namespace Velvonix.UserControls
                 case "resave":
                     return true;
 
+                // As the writer writes several nets: for a document of two pages or more and nothing else.
+                case "multisave":
+                case "remultisave":
+                    return PNMLIO.PNMLIO.ConsistsOfPages(EditState.Net.Document) && EditState.Net.Document.page.Count > 1;
+
                 case "save unsaved": return unsaved;
 
                 case "save as image":
@@ -275,6 +280,8 @@ namespace Velvonix.UserControls
                 case "import": openPNML(true, true); break;
                 case "save": savePNML(true); break;
                 case "resave": savePNML(false); break;
+                case "multisave": EditState.Net.Document.TryToWriteAsMultipleNets = true; savePNML(true); break;
+                case "remultisave": EditState.Net.Document.TryToWriteAsMultipleNets = true; savePNML(false); break;
 
                 // Clearing the undo history marks the model as saved, because unsaved is read from
                 // CanUndo. The history is kept if the user cancels or the save fails.
