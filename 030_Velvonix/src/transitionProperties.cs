@@ -321,9 +321,8 @@ namespace Velvonix
 			// 
 			// gbOutputWeights
 			// 
-			this.gbOutputWeights.Anchor = ((System.Windows.Forms.AnchorStyles)((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
-            | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right)));
+			this.gbOutputWeights.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
+            | System.Windows.Forms.AnchorStyles.Left)));
 			this.gbOutputWeights.Controls.Add(this.ucOutputWeights);
 			this.gbOutputWeights.ForeColor = System.Drawing.SystemColors.ControlText;
 			this.gbOutputWeights.Location = new System.Drawing.Point(192, 168);
@@ -373,8 +372,6 @@ namespace Velvonix
 			// 
 			// gbCost
 			// 
-			this.gbCost.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right)));
 			this.gbCost.Controls.Add(this.lblFixedCost);
 			this.gbCost.Controls.Add(this.tbCostFixed);
 			this.gbCost.Controls.Add(this.tbCostVariable);
@@ -389,8 +386,6 @@ namespace Velvonix
 			// 
 			// gbWeight
 			// 
-			this.gbWeight.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right)));
 			this.gbWeight.Controls.Add(this.tbWeight);
 			this.gbWeight.ForeColor = System.Drawing.SystemColors.ControlText;
 			this.gbWeight.Location = new System.Drawing.Point(192, 112);

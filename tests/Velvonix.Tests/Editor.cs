@@ -144,6 +144,32 @@ namespace Velvonix.Tests
             try { run(); } finally { timer.Stop(); timer.Dispose(); }
         }
 
+        /// <summary>The button of a shown command bar for the command (null: the drop-down one).</summary>
+        public static ToolBarButton Button(MainForm main, string command)
+        {
+            return All(main).OfType<VelvonixCommandBars>().Single().Controls.OfType<ToolBar>().Where(b => b.Visible)
+                .SelectMany(b => b.Buttons.Cast<ToolBarButton>())
+                .Single(b => command == null ? b.DropDownMenu != null : (string)b.Tag == command);
+        }
+
+        /// <summary>
+        /// Clicks the button (on its arrow for the drop-down one) as a person does: it must be
+        /// enabled, inside its bar, and not covered by another control of the bars.
+        /// </summary>
+        public static void Press(MainForm main, string command)
+        {
+            var button = Button(main, command);
+            var bar = (ToolBar)button.Parent;
+            var r = button.Rectangle;
+            var at = new Point(command == null ? r.Right - 3 : r.X + r.Width / 2, r.Y + r.Height / 2);
+            var onBars = at + (Size)bar.Location;
+            Assert.True(button.Enabled && bar.ClientRectangle.Contains(at) && bar.Parent.ClientRectangle.Contains(onBars), command + " can't be clicked");
+            Assert.Same(bar, bar.Parent.Controls.Cast<Control>().First(c => c.Visible && c.Bounds.Contains(onBars)));
+            foreach (var handler in new[] { "OnMouseDown", "OnMouseUp" })
+                typeof(Control).GetMethod(handler, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                    .Invoke(bar, new object[] { new MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0) });
+        }
+
         /// <summary>Runs <paramref name="run"/>, answering each dialog it opens with <paramref name="button"/>.</summary>
         public static void Clicking(Action run, string button)
         {

@@ -170,25 +170,36 @@ namespace Velvonix.Tests
             });
         }
 
+        /// <summary>Runs <paramref name="open"/>, which pops up the menu; a person picks the item from it.</summary>
+        static void Pick(ContextMenu menu, string text, Action open)
+        {
+            bool picked = false;
+            var timer = new Timer { Interval = 100 };
+            timer.Tick += (s, e) =>
+            {
+                timer.Stop();
+                menu.MenuItems.Cast<MenuItem>().Single(m => m.Text == text).PerformClick();
+                typeof(ContextMenu).GetMethod("Hide", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(menu, null);
+                picked = true;
+            };
+            EventHandler popup = (s, e) => timer.Start();
+            menu.Popup += popup;
+            try
+            {
+                open();
+                for (int i = 0; i < 50 && !picked; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
+            }
+            finally { menu.Popup -= popup; timer.Dispose(); }
+        }
+
         [Fact]
         public void ZoomFromTheMenuAndItsPresetsAndCenterOnTheDiagram()
         {
             _editor.WithNet((main, panel, editor) =>
             {
                 panel.AutoZoom = false;
-                // The preset menu pops up at the pointer; a person picks 200 % from it.
-                var presets = panel.CmZoomValues;
-                var timer = new Timer { Interval = 100 };
-                timer.Tick += (s, e) =>
-                {
-                    timer.Stop();
-                    presets.MenuItems.Cast<MenuItem>().Single(m => m.Text == "200 %").PerformClick();
-                    typeof(ContextMenu).GetMethod("Hide", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(presets, null);
-                };
-                presets.Popup += (s, e) => timer.Start();
-                Item(main, "View", "Scale by ...").PerformClick();
-                for (int i = 0; i < 50 && editor.DiagramScale != 2; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
-                timer.Dispose();
+                // The preset menu pops up at the pointer.
+                Pick(panel.CmZoomValues, "200 %", Item(main, "View", "Scale by ...").PerformClick);
                 Assert.Equal(2, editor.DiagramScale, 3);
                 Assert.True(panel.CmZoomValues.MenuItems.Cast<MenuItem>().Single(m => m.Text == "200 %").Checked);
 
@@ -205,6 +216,23 @@ namespace Velvonix.Tests
                     Assert.True(editor.ClientRectangle.Contains(Point.Round((PointF)toScreen.Invoke(editor, new object[] { corner }))));
                 Assert.NotEqual(2, editor.DiagramScale, 3);
                 panel.Apply("AutoZoom?");
+            });
+        }
+
+        [Fact]
+        public void ZoomInOutAndAPresetFromTheZoomBar()
+        {
+            _editor.WithNet((main, panel, editor) =>
+            {
+                panel.AutoZoom = false;
+                var scale = editor.DiagramScale;
+                Editor.Press(main, "ZoomIn");
+                Assert.True(editor.DiagramScale > scale);
+                Editor.Press(main, "ZoomOut");
+                Editor.Press(main, "ZoomOut");
+                Assert.True(editor.DiagramScale < scale);
+                Pick(panel.CmZoomValues, "200 %", () => Editor.Press(main, null));
+                Assert.Equal(2, editor.DiagramScale, 3);
             });
         }
 

@@ -109,12 +109,8 @@ namespace Velvonix.Tests
             WithNet(new Point(50, 50), new Point(100, 50), new Point(150, 50), (panel, editor, node) =>
             {
                 Editor.Answering<transitionProperties>(() => DoubleClick(editor, 100, 50), f =>
-                {
-                    Editor.All(f).Single(c => c.Name == "tbName").Text = "task";
-                    Ok(f, "tbWeight", c => c.Text = "3");
-                });
-                var t = (PNMLTransition)node("task");
-                Assert.Equal(3, t.Weight);
+                    Ok(f, "tbName", c => c.Text = "task"));
+                Assert.NotNull(node("task"));
 
                 Editor.Answering<arcProperties>(() => DoubleClick(editor, 75, 50), f =>
                     Ok(f, "nudTokensConsumed", c => ((NumericUpDown)c).Value = 2));
@@ -127,6 +123,31 @@ namespace Velvonix.Tests
                 Editor.Answering<BlockProperties>(() => DoubleClick(editor, block.Left + 1, block.Top + 1), f =>
                     Ok(f, "tbName", c => c.Text = "stage"));
                 Assert.Equal("stage", Canvas.List(editor.SelectionCopy().Net.ContentAsSelection).OfType<PNMLBlock>().Single().Name);
+            });
+        }
+
+        [Fact]
+        public void FixedCostAndWeightTypedInTheAdvancedTabAreSavedWithTheNet()
+        {
+            var saved = Editor.Temp("saved.pnml");
+            WithNet(new Point(50, 50), new Point(100, 50), new Point(150, 50), (panel, editor, node) =>
+            {
+                Editor.Answering<transitionProperties>(() => DoubleClick(editor, 100, 50), f =>
+                {
+                    var page = Editor.All(f).OfType<TabPage>().Single(p => p.Text == "Advanced");
+                    ((TabControl)page.Parent).SelectedTab = page;
+                    foreach (var box in Editor.All(page).Where(c => c.Name == "tbCostFixed" || c.Name == "tbWeight"))
+                        Assert.True(page.ClientRectangle.Contains(page.RectangleToClient(box.RectangleToScreen(box.ClientRectangle))), box.Name + " is outside the tab");
+                    Editor.All(page).Single(c => c.Name == "tbCostFixed").Text = "2.5";
+                    Ok(f, "tbWeight", c => c.Text = "3");
+                });
+                Editor.Answering(() => panel.Apply("save"), saved);
+                panel.Apply("new");
+                panel.SetNextFileToOpen(saved);
+                panel.Apply("reopen");
+                var t = (PNMLTransition)node("t");
+                Assert.Equal(2.5, t.ProcessingCostFixed);
+                Assert.Equal(3, t.Weight);
             });
         }
     }

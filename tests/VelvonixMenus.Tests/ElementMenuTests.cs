@@ -1,4 +1,8 @@
+using System;
+using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
 using PNML;
 using Velvonix.UserControls;
 using Xunit;
@@ -68,6 +72,27 @@ namespace Velvonix.Tests
                 Assert.Equal(1, p1.Marking.Count);
                 Menus.Choose(editor, p1, "case sensitive");
                 Assert.True(p1.IsCaseSensitive);
+            });
+        }
+
+        [Fact]
+        public void TheSameTransitionRightClickedThriceShowsTheSameItemsEachTimeOnlyThoseThatApply()
+        {
+            _editor.WithNet((main, panel, editor) =>
+            {
+                Menus.Open(panel, "p1>t t>p2");
+                var t = Menus.Node(editor, "t");
+                Menus.Click(editor, t);
+                Func<Menu, IEnumerable<MenuItem>> shown = null;
+                shown = m => m.MenuItems.Cast<MenuItem>().Where(i => i.Visible).SelectMany(i => new[] { i }.Concat(i.IsParent ? shown(i) : new MenuItem[0]));
+                Func<Menu, string> texts = m => string.Join(" | ", shown(m).Select(i => i.Text));
+                var menu = Menus.Pop(editor, t, "reduce").Parent;
+                var first = texts(menu);
+                for (int i = 0; i < 2; i++) Assert.Equal(first, texts(Menus.Pop(editor, t, "reduce").Parent));
+                var commands = (IDictionary<MenuItem, string>)typeof(DiagramEditor).GetField("_mi2cmd", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(editor);
+                foreach (var sub in shown(menu).Where(i => i.Text == "reduce" || i.Text == "synthesize" || i.Text == "transform"))
+                    foreach (var item in shown(sub).Where(commands.ContainsKey))
+                        Assert.True(editor.Applies(commands[item]), item.Text + " does not apply");
             });
         }
 

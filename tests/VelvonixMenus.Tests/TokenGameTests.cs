@@ -33,10 +33,10 @@ namespace Velvonix.Tests
                     Menus.Mouse(player, "OnMouseDown", Menus.At(Menus.Node(player, "t")), MouseButtons.Left, 1);
                     System.Func<int> p2 = () => ((PNMLPlace)Menus.Node(player, "p2")).Marking.Count;
                     Assert.Equal(1, p2());
-                    panel.Apply("undo");
+                    Editor.Press(main, "undo");
                     Assert.Equal(0, p2());
-                    Assert.True(panel.Applies("redo"));
-                    panel.Apply("redo");
+                    Assert.False(Editor.Button(main, "undo").Enabled);
+                    Editor.Press(main, "redo");
                     Assert.Equal(1, p2());
                 }
                 finally
@@ -151,16 +151,14 @@ namespace Velvonix.Tests
                 try
                 {
                     side.Mode.SetValue(InterfaceMode.autoGaming);
-                    Assert.True(panel.Applies("StartFixed"));
-                    panel.Apply("StartFixed");
+                    Editor.Press(main, "StartFixed");
                     for (int i = 0; i < 10; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(50); }
-                    Assert.True(panel.Applies("Stop"));
-                    panel.Apply("Stop");
+                    Editor.Press(main, "Stop");
                     for (int i = 0; i < 100 && panel.Applies("Stop"); i++) { Application.DoEvents(); System.Threading.Thread.Sleep(50); }
-                    Assert.False(panel.Applies("Stop"));
+                    Assert.False(Editor.Button(main, "Stop").Enabled);
                     // a fixed run is resumed as a fixed run only
-                    Assert.True(panel.Applies("StartFixed"));
-                    Assert.False(panel.Applies("Start"));
+                    Assert.True(Editor.Button(main, "StartFixed").Enabled);
+                    Assert.False(Editor.Button(main, "Start").Enabled);
                     var run = Editor.All(panel).OfType<DiagramAutoPlayer>().Single();
                     Assert.True(((PNMLPlace)Menus.Node(run, "p1")).Marking.Count > 0);
 

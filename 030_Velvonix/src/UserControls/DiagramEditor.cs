@@ -1317,7 +1317,9 @@ namespace Velvonix.UserControls
                 if (mi.IsParent)
                 {
                     // A submenu is shown only if at least one of its items is shown. Each submenu
-                    // is counted as one visible item for its parent.
+                    // is counted as one visible item for its parent. It is shown before its items
+                    // are worked out: showing a hidden submenu shows all of its items again.
+                    mi.Visible = true;
                     mi.Visible = setStateOfItems(mi) > 0;
                     cnt++;
                     continue; // non-declared MenuItems

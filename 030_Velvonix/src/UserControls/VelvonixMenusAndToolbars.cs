@@ -67,7 +67,7 @@ namespace Velvonix.UserControls {
 			this.tbrFile.AutoSize = false;
 			this.tbrFile.Cursor = System.Windows.Forms.Cursors.Hand;
 			this.tbrFile.Divider = false;
-			this.tbrFile.Dock = System.Windows.Forms.DockStyle.Left;
+			this.tbrFile.Dock = System.Windows.Forms.DockStyle.None;
 			this.tbrFile.DropDownArrows = true;
 			this.tbrFile.Location = new System.Drawing.Point(0, 0);
 			this.tbrFile.Name = "tbrFile";
@@ -81,7 +81,7 @@ namespace Velvonix.UserControls {
 			this.tbrEdit.AutoSize = false;
 			this.tbrEdit.Cursor = System.Windows.Forms.Cursors.Hand;
 			this.tbrEdit.Divider = false;
-			this.tbrEdit.Dock = System.Windows.Forms.DockStyle.Left;
+			this.tbrEdit.Dock = System.Windows.Forms.DockStyle.None;
 			this.tbrEdit.DropDownArrows = true;
 			this.tbrEdit.Location = new System.Drawing.Point(76, 0);
 			this.tbrEdit.Name = "tbrEdit";
@@ -95,9 +95,9 @@ namespace Velvonix.UserControls {
 			this.tbrManualGame.AutoSize = false;
 			this.tbrManualGame.Cursor = System.Windows.Forms.Cursors.Hand;
 			this.tbrManualGame.Divider = false;
-			this.tbrManualGame.Dock = System.Windows.Forms.DockStyle.Left;
+			this.tbrManualGame.Dock = System.Windows.Forms.DockStyle.None;
 			this.tbrManualGame.DropDownArrows = true;
-			this.tbrManualGame.Location = new System.Drawing.Point(472, 0);
+			this.tbrManualGame.Location = new System.Drawing.Point(0, 0);
 			this.tbrManualGame.Name = "tbrManualGame";
 			this.tbrManualGame.ShowToolTips = true;
 			this.tbrManualGame.Size = new System.Drawing.Size(100, 24);
@@ -109,9 +109,9 @@ namespace Velvonix.UserControls {
 			this.tbrAutoGame.AutoSize = false;
 			this.tbrAutoGame.Cursor = System.Windows.Forms.Cursors.Hand;
 			this.tbrAutoGame.Divider = false;
-			this.tbrAutoGame.Dock = System.Windows.Forms.DockStyle.Left;
+			this.tbrAutoGame.Dock = System.Windows.Forms.DockStyle.None;
 			this.tbrAutoGame.DropDownArrows = true;
-			this.tbrAutoGame.Location = new System.Drawing.Point(572, 0);
+			this.tbrAutoGame.Location = new System.Drawing.Point(0, 0);
 			this.tbrAutoGame.Name = "tbrAutoGame";
 			this.tbrAutoGame.ShowToolTips = true;
 			this.tbrAutoGame.Size = new System.Drawing.Size(76, 24);
@@ -123,7 +123,8 @@ namespace Velvonix.UserControls {
 			this.tbrZoom.AutoSize = false;
 			this.tbrZoom.Cursor = System.Windows.Forms.Cursors.Hand;
 			this.tbrZoom.Divider = false;
-			this.tbrZoom.Dock = System.Windows.Forms.DockStyle.Right;
+			this.tbrZoom.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Right)));
+			this.tbrZoom.Dock = System.Windows.Forms.DockStyle.None;
 			this.tbrZoom.DropDownArrows = true;
 			this.tbrZoom.Location = new System.Drawing.Point(661, 0);
 			this.tbrZoom.Name = "tbrZoom";
@@ -174,6 +175,12 @@ namespace Velvonix.UserControls {
 
 		}
 		#endregion
+
+		/// <summary>
+		/// Toolbar buttons keep their size when the window is scaled to its font, so the bars and
+		/// the zoom box laid over the zoom bar's buttons keep theirs too.
+		/// </summary>
+		protected override void ScaleCore(float dx, float dy) {}
 
 		/// <summary>
 		/// Share commands with all command bars
