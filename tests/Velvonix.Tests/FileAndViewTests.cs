@@ -47,12 +47,8 @@ namespace Velvonix.Tests
             var saved = Editor.Temp("pages.pnml");
             _editor.WithNet((main, panel, editor) =>
             {
-                var file = main.Menu.MenuItems.Cast<MenuItem>().Single(m => m.Text == "File");
-                Func<List<MenuItem>> multi = () =>
-                {
-                    typeof(MenuItem).GetMethod("OnPopup", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(file, new object[] { EventArgs.Empty });
-                    return file.MenuItems.Cast<MenuItem>().Where(m => m.Text.StartsWith("Save (as multiple nets)")).ToList();
-                };
+                Func<MenuItem[]> multi = () => new[] { MenuJobTests.Item(main, "File", "Save (as multiple nets)"),
+                    MenuJobTests.Item(main, "File", "Save (as multiple nets) As ...") };
                 panel.Apply("select all");
                 panel.Apply("change to subnet");
                 Assert.Equal(new[] { false, false }, multi().Select(m => m.Visible));

@@ -20,7 +20,7 @@ namespace Velvonix.Tests
         readonly Editor _editor;
         public MenuJobTests(Editor editor) { _editor = editor; }
 
-        static MenuItem Item(MainForm main, string menu, string text)
+        internal static MenuItem Item(MainForm main, string menu, string text)
         {
             var m = main.Menu.MenuItems.Cast<MenuItem>().Single(x => x.Text == menu);
             typeof(MenuItem).GetMethod("OnPopup", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(m, new object[] { EventArgs.Empty });
