@@ -111,6 +111,9 @@ namespace BaseControls {
       // The source is cast first as DataTable, then as DataView; any other type or null leaves the
       // grid untouched.
       setMyTableStyles();
+      if (myDataTable != null) {
+        myDataTable.ColumnChanged -= new DataColumnChangeEventHandler(me_ColumnChanged);
+      }
       myDataTable = null;
       DataTable dt;
       try {
@@ -172,8 +175,8 @@ namespace BaseControls {
         }
       }
       this.myDataTable = dt;
-      // This subscribes again on every resize, so the same table can receive several ColumnChanged
-      // handlers.
+      // The handler on the previous table was removed above, so only the current table holds one
+      // ColumnChanged handler.
       this.myDataTable.ColumnChanged += new DataColumnChangeEventHandler(me_ColumnChanged);
     }
 
