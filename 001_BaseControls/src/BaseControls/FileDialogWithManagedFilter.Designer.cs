@@ -89,7 +89,7 @@ namespace BaseControls {
 				fileType = fileTypeToUse();
 				string extension = Path.GetExtension(_fileDialog.FileName);
 				extension = (extension.IndexOf('.') == 0) ? extension.Substring(1) : extension;
-				if (_filter.ExtensionsForFileType(fileType).Contains(extension) && mayOverwriteIfExists()) break;
+				if (_filter.ExtensionsForFileType(fileType).Contains(extension) && (!(_fileDialog is SaveFileDialog) || mayOverwriteIfExists())) break;
 				_fileDialog.FileName = Path.GetFileNameWithoutExtension(_fileDialog.FileName);
 			}
 
