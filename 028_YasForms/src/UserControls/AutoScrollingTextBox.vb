@@ -34,9 +34,9 @@ Public Class AutoScrollingTextBox
                 MeasureFontFormatFlags = MeasureFontFormatFlags Or StringFormatFlags.NoWrap
             End If
             'this calculates the number of chars being displayed horizontally:
-            Dim textSize As SizeF = Graphics.MeasureString(Me.Text, Me.Font, Int32.MaxValue, _
+            Dim textSize As SizeF = Graphics.MeasureString(Me.Text, Me.Font, If(WordWrap, Me.ClientSize.Width, Int32.MaxValue), _
                 New System.Drawing.StringFormat(MeasureFontFormatFlags))
-            ' Int32.MaxValue width keeps the measurement from wrapping.
+            ' Wrapped text is measured at the client width; Int32.MaxValue keeps unwrapped text from wrapping.
             Dim newWithScrollBars As ScrollBars = ScrollBars.None
             ' A debatable fudge factor on Textbox's left & right borders:
             If textSize.Width * 1.1 > Me.Width Then

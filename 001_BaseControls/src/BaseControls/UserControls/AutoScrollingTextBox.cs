@@ -61,9 +61,10 @@ namespace BaseControls.UserControls
                     sf |= StringFormatFlags.DirectionRightToLeft;
                 if (!this.WordWrap)
                     sf |= StringFormatFlags.NoWrap;
-                // Width int.MaxValue lets unwrapped text report its full width, and flags follow
-                // the box's wrap and direction settings.
-                SizeF sz = g.MeasureString(this.Text, this.Font, int.MaxValue, new StringFormat(sf));
+                // Wrapped text is measured at the client width, unwrapped text at int.MaxValue to
+                // get its full width; flags follow the box's wrap and direction settings.
+                SizeF sz = g.MeasureString(this.Text, this.Font,
+                    this.WordWrap ? this.ClientSize.Width : int.MaxValue, new StringFormat(sf));
 
                 // See if we need the horizontal scrollbar
                 ScrollBars horzBar = ScrollBars.None;
