@@ -15,7 +15,7 @@ Public Class XmlControl
     End Sub
 
     ''' <summary>
-    ''' The setter only parses Value into the document and leaves the displayed text unchanged.
+    ''' The setter parses Value into the document and shows Value as the text.
     ''' Malformed XML throws and leaves an empty document.
     ''' </summary>
     Public Overrides Property Text() As String
@@ -27,6 +27,7 @@ Public Class XmlControl
             ' Without a resolver, no external DTDs or entities are fetched while loading.
             _xDoc.XmlResolver = Nothing
             _xDoc.LoadXml(Value)
+            MyBase.Text = Value
         End Set
     End Property
 
@@ -46,7 +47,13 @@ Public Class XmlControl
     Public Property Document() As XmlDocument
         Get
             ' A deep clone is returned, so callers cannot change the document behind the displayed
-            ' text.
+            ' text. Text the user edited is parsed again first.
+            If MyBase.Text <> textFromXml Then
+                Dim doc As New XmlDocument
+                doc.XmlResolver = Nothing
+                doc.LoadXml(MyBase.Text)
+                _xDoc = doc
+            End If
             Return CType(_xDoc.CloneNode(True), XmlDocument)
         End Get
         Set(ByVal Value As XmlDocument)

@@ -43,13 +43,14 @@ namespace BaseControls.UserControls {
       get {
         return base.Text;
       }
-      // Setting Text only reparses into the document and does not change the displayed text;
+      // Setting Text reparses into the document and updates the displayed text;
       // malformed XML throws from LoadXml. A null resolver stops external DTDs and entities from
       // being fetched.
       set {
         _xDoc = new XmlDocument();
         _xDoc.XmlResolver = null;
         _xDoc.LoadXml(value);
+        base.Text = value;
       }
     }
 
@@ -73,6 +74,12 @@ namespace BaseControls.UserControls {
       get {
         // A deep copy is returned so callers cannot change the edited document without going
         // through the setter.
+        if (base.Text != this.textFromXml) {
+          XmlDocument doc = new XmlDocument();
+          doc.XmlResolver = null;
+          doc.LoadXml(base.Text);
+          _xDoc = doc;
+        }
         return (XmlDocument)_xDoc.CloneNode(true);
       }
       set {
