@@ -108,7 +108,7 @@ namespace PNML.Collections  {
         public void ClearCased() {
             // Reading through the indexer first converts each bag to match its place, then clears
             // it.
-            foreach (PNMLPlace place in _placeMarking.Keys) this[place].ClearCased();
+            foreach (PNMLPlace place in new ArrayList(_placeMarking.Keys)) this[place].ClearCased();
         }
 
         public void RecursivelyClear() {
