@@ -36,14 +36,21 @@ namespace PNML {
                         Connecting.Connect(a.placeNode, place, "outflow");
                         break;
                     case "outflow":
-                        // Linking two places inserts exactly one transition; it takes the weight
+                        // Linking two places inserts exactly one transition, inside the page, where
+                        // it is the one new member of the inner place's postset; it takes the weight
                         // that the old transition gave this output place.
-                        PNMLTransition t = Connecting.Connect(a.placeNode, place, "inflow").Transitions.One;
+                        var before = place.Postset;
+                        Connecting.Connect(a.placeNode, place, "inflow");
+                        PNMLTransition t = null;
+                        foreach (PNMLTransition x in place.Postset) if (!before.Contains(x)) t = x;
                         t.Weight = trans.OutputWeight(a.placeNode);
                         break;
                     case "biflow":
                         Connecting.Connect(a.placeNode, place, "outflow");
-                        PNMLTransition t2 = Connecting.Connect(a.placeNode, place, "inflow").Transitions.One;
+                        var before2 = place.Postset;
+                        Connecting.Connect(a.placeNode, place, "inflow");
+                        PNMLTransition t2 = null;
+                        foreach (PNMLTransition x in place.Postset) if (!before2.Contains(x)) t2 = x;
                         t2.Weight = trans.OutputWeight(a.placeNode);
                         break;
                 }
