@@ -133,6 +133,7 @@ namespace PNML.Observation
             // The new observatory is registered before the chain is built, so a later lookup
             // returns it without rebuilding.
             _type2obs.Add(t, result);
+            IPNMLObjectObservatory requested = result;
             IPNMLObjectObservatory cObservatory;
             // The walk goes up the base types until PNMLObject; each type's updater is attached to
             // its new parent observatory.
@@ -156,9 +157,8 @@ namespace PNML.Observation
                 t = cType;
                 result = cObservatory;
             }
-            // The returned value is the last observatory reached in the walk, which is the
-            // first-created one only when t already had an observatory or is PNMLObject itself.
-            return result;
+            // The returned value is the observatory created for the requested type.
+            return requested;
         }
 
         #endregion
