@@ -50,7 +50,7 @@ namespace PNML {
 
         public PNMLRole ExistingOrNewRoleNamed(string name) {
             PNMLRole r = ExistingRoleNamed(name);
-            // A new role is created here but is not added to Roles.
+            // A new role is created here; its constructor adds it to Roles (through PNMLNet.Add).
             return r ?? new PNMLRole(name, this);
         }
 
@@ -224,7 +224,7 @@ namespace PNML {
         }
 
         /// <summary>
-        /// Depth-first search through any place, cased or not; visited nodes stop cycles, and a
+        /// Depth-first search through case-sensitive places only; visited nodes stop cycles, and a
         /// collector is returned even if it was seen before.
         /// </summary>
         private static PNMLTransition findCollector(PNMLs<PNMLNode> visited, PNMLTransition trans) {
@@ -234,7 +234,7 @@ namespace PNML {
                 return null;
             visited.Add(trans);
             foreach (PNMLPlace p in trans.PostDerefBag) {
-                if (visited.Contains(p)) continue;
+                if (visited.Contains(p) || !p.IsCaseSensitive) continue;
                 visited.Add(p);
                 foreach (PNMLTransition to in p.PostDerefBag) {
                     PNMLTransition col = findCollector(visited, to);
