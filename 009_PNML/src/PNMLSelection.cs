@@ -501,7 +501,7 @@ namespace PNML
         /// </summary>
         public IPNMLSelection CloneTo(IPNMLNet net)
         {
-            IPNMLSelection s = new PNMLSelection(Net);
+            IPNMLSelection s = new PNMLSelection(net);
             foreach (PNMLElement elem in this)
             {
                 PNMLElement e = net.Document.NetElementByID(elem.Id);
