@@ -37,6 +37,7 @@ namespace PNML
             private class PNMLTransitionMarkingTimeEnumerable : IPNMLTimeEnumerable
             {
                 private readonly PNMLTimedTransitionMarking _ttm;
+                private readonly PNMLTransition _trans;
 
                 public PNMLTransitionMarkingTimeEnumerable(PNMLTimedTransitionMarking ttm)
                 {
@@ -44,20 +45,21 @@ namespace PNML
                 }
 
                 /// <summary>
-                /// The transition is ignored, so this enumerates all production times, not only
-                /// those of the given transition.
+                /// This enumerates only the production times at which the given transition has
+                /// jobs.
                 /// </summary>
                 public PNMLTransitionMarkingTimeEnumerable(
                     PNMLTimedTransitionMarking ttm, PNMLTransition trans)
                 {
                     _ttm = ttm;
+                    _trans = trans;
                 }
 
                 #region IPNMLTimeEnumerable Members
 
                 public PNML.Collections.IPNMLTimeEnumerator GetEnumerator()
                 {
-                    return new PNMLTimeEnumerator(_ttm);
+                    return new PNMLTimeEnumerator(_ttm, _trans);
                 }
 
                 #endregion
@@ -67,10 +69,19 @@ namespace PNML
                 private class PNMLTimeEnumerator : IPNMLTimeEnumerator
                 {
                     private readonly System.Collections.IEnumerator _timeEnumerator;
+                    private readonly PNMLTimedTransitionMarking _ttm;
+                    private readonly PNMLTransition _trans;
 
                     public PNMLTimeEnumerator(PNMLTimedTransitionMarking ttm)
                     {
                         _timeEnumerator = ttm._transitionMarkingsByTime.Keys.GetEnumerator();
+                    }
+
+                    public PNMLTimeEnumerator(PNMLTimedTransitionMarking ttm, PNMLTransition trans)
+                    {
+                        _timeEnumerator = ttm._transitionMarkingsByTime.Keys.GetEnumerator();
+                        _ttm = ttm;
+                        _trans = trans;
                     }
 
                     #region IPNMLTimeEnumerator Members
@@ -92,7 +103,13 @@ namespace PNML
                     /// <returns>whether moved ahead</returns>
                     public bool MoveNext()
                     {
-                        return _timeEnumerator.MoveNext();
+                        while (_timeEnumerator.MoveNext())
+                        {
+                            if (_trans == null ||
+                                _ttm.item((double)_timeEnumerator.Current).SomeJobFor(_trans) != null)
+                                return true;
+                        }
+                        return false;
                     }
                     /// <summary>
                     /// Reset of time enumerator.
@@ -270,8 +287,8 @@ namespace PNML
                 PNMLTransitionMarking mark = item(time);
                 if (mark == null) return null;
                 PNMLJob result = mark.RemoveSomeMatch(trans, jobSpec);
-                // This assumes a match was found; a null result from RemoveSomeMatch would fail
-                // here.
+                // Without a match nothing was removed, so null is returned.
+                if (result == null) return null;
                 if (result.Worker != null && _busyActors != null)
                     _busyActors.Remove(result.Worker);
                 // Emptied time slots are removed so the earliest key has jobs.
