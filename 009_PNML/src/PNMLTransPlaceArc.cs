@@ -110,6 +110,7 @@ namespace PNML
                 case "outflow":
                     if (value > 0)
                     {
+                        if (!CanSetFullType("biflow")) return;
                         SetFullType("biflow");
                         if (FullType != "biflow") return;
                     }
@@ -118,6 +119,7 @@ namespace PNML
                 case "biflow":
                     if (value == 0)
                     {
+                        if (!CanSetFullType("outflow")) return;
                         SetFullType("outflow");
                         if (FullType != "outflow") return;
                     }
