@@ -217,9 +217,9 @@ namespace PNML
 		public override PNMLTokenContent Any(IUniform01RandomGenerator gen)
 		{
 			if(IsEmpty) return null;
-			// Index is floor(r*(Count-1)); with Count 3 and r in [0,1) it is 0 or 1, so the last
-			// token is picked only when Count is 1.
-			int i = Convert.ToInt32(Math.Floor(gen.NextDouble*(_tokens.Count-1)));
+			// Index is floor(r*Count); with r in [0,1) it is 0 to Count-1, so every
+			// token can be picked.
+			int i = Convert.ToInt32(Math.Floor(gen.NextDouble*_tokens.Count));
 			return (PNMLTokenContent)_tokens[i];
 		}
 
