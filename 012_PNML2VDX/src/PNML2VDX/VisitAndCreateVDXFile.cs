@@ -86,7 +86,7 @@ namespace PNML2VDX
                             if (kind != "" && !_kind2master.ContainsKey(kind))
                                 _kind2master.Add(kind, props.ParentNode.ParentNode.ParentNode);
                     } else {
-                        var valueElem = props.SelectSingleNode("Value");
+                        var valueElem = SelectSingleNode(props, "Value");
                         if (valueElem != null) {
                             var kind = valueElem.InnerText;
                             if (kind != "" && !_kind2master.ContainsKey(kind))
