@@ -25,9 +25,9 @@ namespace PNML.Collections
 
         public override void Add(T item)
         {
-            // current - (-1) is current + 1; members above that index are dropped before the new
+            // Members from index current onward are dropped before the new
             // one goes in.
-            for (var i = list.Count - 1; i >= current - (-1); i--)
+            for (var i = list.Count - 1; i >= current; i--)
                 RemoveAt(i);
 
             current++;
@@ -36,7 +36,7 @@ namespace PNML.Collections
 
         public T Pop()
         {
-            if (IsEmpty)
+            if (IsEmpty || current <= 0)
                 return null;
 
             // Moves the position back; the member stays in the list for Unpop.
@@ -46,11 +46,10 @@ namespace PNML.Collections
 
         public T Unpop()
         {
-            if (IsEmpty)
+            if (IsEmpty || current >= list.Count)
                 return null;
 
-            current++;
-            return list[current];
+            return list[current++];
         }
     }
 }
