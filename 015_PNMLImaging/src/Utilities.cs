@@ -81,6 +81,7 @@ namespace PNMLImaging
 			if (fileExt == "") return null;
 			if (fileExt.StartsWith("."))
 				fileExt = fileExt.Substring(1);
+			fileExt = fileExt.ToLower();
 
 			if (_extension2encoder.Contains(fileExt))
 				return (ImageCodecInfo)_extension2encoder[fileExt];
@@ -92,9 +93,8 @@ namespace PNMLImaging
 		/// </summary>
 		public static ImageFormat ImageFormat(string fileExt)
 		{
-			// The match is case-sensitive and needs the leading dot, so ".EPS" falls through to
-			// the encoder lookup.
-			switch (fileExt)
+			// The match needs the leading dot, so "eps" falls through to the encoder lookup.
+			switch (fileExt.ToLower())
 			{
 				case ".eps":	return Eps;
 				case ".emf":	return System.Drawing.Imaging.ImageFormat.Emf;
