@@ -539,7 +539,7 @@ namespace PNMLImaging {
                         // HitSupportPoint. With twoExtra they shift one slot to make room for the
                         // extra source point.
                         if (twoExtra) {
-                                for (int i = 1; i <= rc.Length - 2; i++) {
+                                for (int i = 1; i <= rc.Length - 4; i++) {
                                         rc[i + 1] = MathByC.ToF(arc.SupportPoints[i]);
                                 }
                         }
