@@ -124,7 +124,7 @@ namespace PNMLIO
 			_nrErrorsInLastSchema = 0;
 			try
 			{
-				new XmlTextReader(Installation.FullPathToFile("XMLSchema\\Velvonix_EPNML.xsd"));
+				_schema = XmlSchema.Read(new XmlTextReader(Installation.FullPathToFile("XMLSchema\\Velvonix_EPNML.xsd")), schemaHandler);
 			}
 			catch (Exception)
 			{
@@ -172,6 +172,7 @@ namespace PNMLIO
         validatedReader.Schemas.Add(GetSchema());
 	      validatedReader.ValidationType = ValidationType.Schema;
         validationPasser = new ValidationEventPasser(validatedReader, _errorHandler);
+        rdr = validatedReader;
       }
 
       // Parse document for root element at once:
@@ -331,7 +332,9 @@ namespace PNMLIO
           {
             foreach(XmlNode actorNode in actorNames)
             { 
-              string actorName = getElementValue(actorNode["text"], false, false);
+              string actorName = pnmlAttributeValue(actorNode, "name", false);
+              if (actorName == "")
+                actorName = getElementValue(actorNode["text"], false, false);
               role.AddActor(actorName);
             }
           }
@@ -465,7 +468,7 @@ namespace PNMLIO
 				return 0.0;
 			try
 			{
-				return Convert.ToDouble(s);
+				return toDouble(s);
 			}
 			catch (InvalidCastException)
 			{
