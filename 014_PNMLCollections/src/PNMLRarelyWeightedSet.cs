@@ -27,7 +27,9 @@ namespace PNML.Collections
 
         public void AddWeightedSet(IPNMLWeightedSetRO<T> ws)
         {
-            foreach (var o in ws)
+            var members = new PNMLSequence<T>();
+            members.AddRange(ws);
+            foreach (var o in members)
                 SetWeight(o, Weight(o) + ws.Weight(o));
         }
 

@@ -69,8 +69,11 @@ namespace PNML.Collections
 
         public void AddWeightedSet(IPNMLWeightedSetRO<T> ws)
         {
-            // Weights add per element, so a member in both sets gets the sum.
-            foreach (var o in ws)
+            // Weights add per element, so a member in both sets gets the sum. The members are
+            // copied first, so a set can be added to itself.
+            var members = new PNMLSequence<T>();
+            members.AddRange(ws);
+            foreach (var o in members)
                 SetWeight(o, Weight(o) + ws.Weight(o));
         }
 

@@ -96,7 +96,12 @@ namespace PNMLModifiers.Collections
 
 		public void AddWeightedSet(IPNMLIModifierWeightedSetReadOnly weightedSet)
 		{
+			var elems = new System.Collections.Generic.List<IPNMLModifier>();
 			foreach (var e in weightedSet)
+			{
+				elems.Add(e);
+			}
+			foreach (var e in elems)
 			{
 				// Summing through SetWeight means a combined weight that is not positive removes
 				// the element.
