@@ -6,11 +6,11 @@ namespace PNMLModifiers  {
   {
     /// <summary>
     /// A spec starting with "non" turns the aspect off, e.g. "nonX" gives aspect 'X' with wanted
-    /// false. A spec shorter than three characters makes Substring throw.
+    /// false. A spec without that prefix, however short, turns the aspect on.
     /// </summary>
     public PNMLChangeStoreArcAspect(string spec)
     {
-      if (spec.Substring(0, 3) == "non")
+      if (spec.StartsWith("non", StringComparison.Ordinal))
       {
 	_wanted = false;
 	spec = spec.Substring(3);
