@@ -9,20 +9,21 @@ namespace PNMLModifiers
 	{
 		public override bool Applies(IPNMLSelectionRO sel)
 		{
-			// Maps each transition to the first selected arc touching it; a later arc with the
-			// same transition and place is a candidate to merge.
-			var firstTouched = new PNMLMapping<PNMLElement, PNMLElement>();
+			// Maps each transition and place pair to the first selected arc touching both; a later
+			// arc with the same transition and place is a candidate to merge.
+			var firstTouched = new Dictionary<KeyValuePair<PNMLElement, PNMLElement>, PNMLTransPlaceArc>();
 			// Iterates over a clone so that Apply's version can remove arcs from the selection
 			// while looping.
 			foreach (var elem in sel.Clone())
 				if (elem is PNMLTransPlaceArc)
 				{
 					var arc2Current = (PNMLTransPlaceArc)elem;
-					if (firstTouched.Of(arc2Current.transNode) == null)
-						firstTouched.SetOf(arc2Current.transNode, arc2Current);
+					var key = new KeyValuePair<PNMLElement, PNMLElement>(arc2Current.transNode, arc2Current.placeNode);
+					PNMLTransPlaceArc arc1;
+					if (!firstTouched.TryGetValue(key, out arc1))
+						firstTouched[key] = arc2Current;
 					else
 					{
-						var arc1 = (PNMLTransPlaceArc)firstTouched.Of(arc2Current.transNode);
 						if (canSwallow(arc1, arc2Current))
 							return true;
 					}
@@ -31,16 +32,17 @@ namespace PNMLModifiers
 		}
 		public override void Apply(IPNMLSelection sel)
 		{
-			var firstTouched = new PNMLMapping<PNMLElement, PNMLElement>();
+			var firstTouched = new Dictionary<KeyValuePair<PNMLElement, PNMLElement>, PNMLTransPlaceArc>();
 			foreach (var elem in sel.Clone())
 				if (elem is PNMLTransPlaceArc)
 				{
 					var arc2Current = (PNMLTransPlaceArc)elem;
-					if (firstTouched.Of(arc2Current.transNode) == null)
-						firstTouched.SetOf(arc2Current.transNode, arc2Current);
+					var key = new KeyValuePair<PNMLElement, PNMLElement>(arc2Current.transNode, arc2Current.placeNode);
+					PNMLTransPlaceArc arc1;
+					if (!firstTouched.TryGetValue(key, out arc1))
+						firstTouched[key] = arc2Current;
 					else
 					{
-						var arc1 = (PNMLTransPlaceArc)firstTouched.Of(arc2Current.transNode);
 						if (canSwallow(arc1, arc2Current))
 						{
 							// The swallowed arc leaves the selection before it is deleted, so the
