@@ -21,8 +21,8 @@ namespace PNMLModifiers
 
 		/// <summary>
 		/// Returns true iff <c>startNode</c> can have arc of type <c>arcType</c>.
-		/// That is, <c>startNode</c> is either a reference place or
-		/// a place of the right type.
+		/// That is, <c>startNode</c> is a place of the right type, or
+		/// a reference place to one.
 		/// </summary>
 		/// <param name="startNode">A place/reference place.</param>
 		/// <param name="arcType">the type of the arc.</param>
@@ -37,9 +37,9 @@ namespace PNMLModifiers
 				return p.IsStore == PNMLTransPlaceArc.IsStoreType(arcType);
 			}
 			
-			// Reference places accept any arc type here; the store rule is checked on the
-			// referenced place by the caller.
-			if (startNode is PNMLReferencePlace) return true;
+			// Reference places follow the same store rule, applied to the place they refer to.
+			if (startNode is PNMLReferencePlace)
+				return startNode.MyPlace.IsStore == PNMLTransPlaceArc.IsStoreType(arcType);
 
 			return false;
 		}
