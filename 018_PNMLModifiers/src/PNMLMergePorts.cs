@@ -14,7 +14,7 @@ namespace PNMLModifiers
 
         private static bool canSwallow(PNMLPort eater, PNMLPort food)
         {
-            return eater.Container == food.Container;
+            return eater != food && eater.Container == food.Container;
         }
 
         private static void swallow(PNMLPort eater, PNMLPort food)
@@ -59,10 +59,12 @@ namespace PNMLModifiers
             // Apply can be called without Applies having been checked first.
             if (eater == null) return; // Precondition not satisfied, yet executed.
 
-            // Every selected port is swallowed, including ones in another container and the eater
-            // itself if it is selected.
+            // Every selected port that shares the eater's container, other than the eater itself,
+            // is swallowed.
             foreach (PNMLPort food in sel.Ports)
             {
+                if (!canSwallow(eater, food)) continue;
+
                 swallow(eater, food);
 
                 sel.Add(eater); // Update all non-deleted ones
