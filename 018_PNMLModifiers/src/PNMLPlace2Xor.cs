@@ -150,14 +150,14 @@ namespace PNMLModifiers
                 new PNMLPlace(
               place.IsStore, place.IsCaseSensitive,
                   newPlaceCenter, place.Dimension, result);
-              // The arc from the Xor to the new place takes the opposite direction type and keeps
+              // The arc from the Xor to the new place takes the opposite direction type and swaps
               // the token counts of the original arc.
               PNMLTransPlaceArc arc =
                 new PNMLTransPlaceArc(
                   PNMLTransPlaceArc.OppositeFullType(a.FullType),
                   xor0, newPlace);
-              arc.SetNrTokensConsumed(a.NrTokensConsumed);
-              arc.SetNrTokensProduced(a.NrTokensProduced);
+              arc.SetNrTokensConsumed(a.NrTokensProduced);
+              arc.SetNrTokensProduced(a.NrTokensConsumed);
               _arc2place.SetOf(a, newPlace);
             }
             return;
