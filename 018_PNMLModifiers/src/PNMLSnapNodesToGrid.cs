@@ -146,7 +146,7 @@ namespace PNMLModifiers
                             (d.X,
                              d.Y);
                         a.SourceAdjacentPoint
-                            = Grid.Snapped(a.SourceAdjacentPoint);
+                            = Grid.Snapped(p);
                     }
                 }
                 if (a.targetNode ==
@@ -162,7 +162,7 @@ namespace PNMLModifiers
                         (d.X,
                          d.Y);
                     a.TargetAdjacentPoint
-                        = Grid.Snapped(a.TargetAdjacentPoint);
+                        = Grid.Snapped(p);
                 }
             }
             return ret;
