@@ -32,8 +32,7 @@ namespace PNMLReductions.Berthelot
 
         public override StringToStringCollection Reduce(IPNMLSelection sel)
         {
-            // The nested loops keep iterating after a delete, so place1 can be removed while later
-            // pairs are still being tested.
+            // The inner loop stops once place1 is deleted, so each place is removed at most once.
             foreach (PNMLPlace place1 in sel.Places)
             {
                 foreach (PNMLPlace place2 in sel.Places)
@@ -47,6 +46,7 @@ namespace PNMLReductions.Berthelot
                             sel.Remove(arc);
                         }
                         place1.Delete();
+                        break;
                     }
                 }
             }
