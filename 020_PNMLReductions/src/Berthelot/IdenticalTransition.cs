@@ -72,9 +72,9 @@ namespace PNMLReductions.Berthelot
                     {
                         foreach (PNMLTransition transition2 in place.PostDerefSet)
                         {
-                            // In Reduce it is this input-place branch that omits the flow-only
-                            // check, the reverse of Applies.
-                            if (transition2.Id != transition.Id && TestIdentical(transition2, transition))
+                            // In Reduce this input-place branch also requires flow-only arcs.
+                            if (transition2.Id != transition.Id && TestIdentical(transition2, transition)
+                                && transition2.HasOnlyFlowArcs && transition.HasOnlyFlowArcs)
                             {
                                 // The loop goes on after transition is deleted, so more matches
                                 // and deletes can follow in the same call.
