@@ -24,8 +24,8 @@ namespace PNMLReductions.Murata
                 {
                     PNMLTransition t = place.PostDerefSet.One;
 
-                    // Reduce leaves out the flow-arc tests, so it may fuse a pair that this check
-                    // rejected.
+                    // Reduce applies the same flow-arc tests, so it fuses only a pair that this
+                    // check accepts.
                     if (
                             t.PreDerefBag.TotalCount == 1
                             && !t.PostDerefBag.IsEmpty
@@ -65,6 +65,8 @@ namespace PNMLReductions.Murata
                             t.PreDerefBag.TotalCount == 1
                             && !t.PostDerefBag.IsEmpty
                             && !t.PostDerefSet.Contains(place)
+                            && place.HasOnlyFlowArcs
+                            && t.HasOnlyFlowArcs
                     )
                     {
 
