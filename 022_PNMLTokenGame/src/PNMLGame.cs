@@ -1034,7 +1034,7 @@ namespace PNMLTokenGame
                 // Jobs that are still complete after the pass need a choice, so time does not
                 // advance.
                 if( CanProduceAnywhere )				               
-					return false;
+					return result;
 				
 				if( tryToAdvanceTime())
 					result = true;
