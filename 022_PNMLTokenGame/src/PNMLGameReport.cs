@@ -477,9 +477,10 @@ namespace PNMLTokenGame {
 			if (source == null || sink == null)
 				return 0;
 			if (!source2NrCollections.Contains(source)) {
-				source2NrCollections.Add(source, m_original[null].NrCollections());
+				source2NrCollections.Add(source, m_original[null].FirstTransition() == source ? m_original[null].NrCollections() : new Map2Double(0));
 				foreach (PNMLCase c in m_original.Cases)
-					source2NrCollections[source] = ((IMap2Double)source2NrCollections[source]).ElementWise(Map2Double.AddDouble, m_original[c].NrCollections());
+					if (m_original[c].FirstTransition() == source)
+						source2NrCollections[source] = ((IMap2Double)source2NrCollections[source]).ElementWise(Map2Double.AddDouble, m_original[c].NrCollections());
 			}
 			return Convert.ToInt32(((IMap2Double)source2NrCollections[source])[sink]);
 		}
