@@ -812,11 +812,12 @@ namespace PNMLUtilities
 				}
 				// otherwise, find out what exponential mean of exponential draws supports this mean and deviation
 				// use truncated rounding for the nr of draws.
+				double oldMean = Mean;
 				try
 				{
 					// From mean = m*n and deviation = sqrt(n)*m it follows that m = deviation^2 /
 					// mean. Example: mean 6, deviation 3 gives m = 9/6 = 1.5.
-					ExponentialMean = Math.Pow(value,2)/Mean;
+					ExponentialMean = Math.Pow(value,2)/oldMean;
 				}
 				catch (OverflowException) 
 				{
@@ -834,6 +835,9 @@ namespace PNMLUtilities
 					// falls back to zero draws.
 					NrExponentialDraws = 0.0; 
 				}
+				// With zero draws ExponentialMean carries the whole mean, so it is set back to it.
+				if (NrExponentialDraws == 0.0)
+					ExponentialMean = oldMean;
 			}
 		}
 
