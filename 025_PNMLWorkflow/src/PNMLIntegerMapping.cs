@@ -90,8 +90,12 @@ namespace PNMLWorkflow {
             int index = 0;
             for (int i = 0; (i <= max); i++) {
                 if ((a1.GetValue(i) != null)) {
-                    a2.SetValue(a1.GetValue(i), index);
-                    ++index;
+                    foreach (object o in map.Keys) {
+                        if ((this[((PNMLNode)(o))] == i)) {
+                            a2.SetValue(o, index);
+                            ++index;
+                        }
+                    }
                 }
             }
             
