@@ -20,12 +20,13 @@ namespace PNMLWorkflow {
         /// without remebering a visisted place twice==strongly connected component for the root node
         /// </summary>
         public IPNMLSelection giveStronglyConnectedComponent(IPNMLSelection sel, PNMLNode start) {
-            // The forward search from start fills sccNodes and returns nodes in finishing order,
+            // The forward search from start fills reached and returns nodes in finishing order,
             // with the last one finished on top.
             IPNMLSelection sccNodes = new PNMLSelection(sel.Net);
+            IPNMLSelection reached = new PNMLSelection(sel.Net);
             bool found = false;
             
-            Stack visitDepth /* finishedNodes */ = visitDFSForward(sel, ref sccNodes, start);
+            Stack visitDepth /* finishedNodes */ = visitDFSForward(sel, ref reached, start);
             
             // Following Kosaraju's method, nodes are popped in reverse finishing order, and a
             // backward search from each one is tried until it reaches start.
@@ -35,7 +36,7 @@ namespace PNMLWorkflow {
                 // Each backward search starts from empty, so the result holds only the last tried
                 // component.
                 sccNodes.Clear();
-                visitDFSBackward(sel, ref sccNodes, n);
+                visitDFSBackward(reached, ref sccNodes, n);
                 
                 found = sccNodes.Contains(start);
             }
