@@ -187,7 +187,7 @@ namespace wellformedfreechoice
             while (r < rowCount && c < colCount)
             {
                 k = 0;
-                // Looks for a lower row with a positive entry in this column. When none is found,
+                // Looks for a lower row with a nonzero entry in this column. When none is found,
                 // k falls back to the last row, and that swap may leave a zero pivot.
                 if (this[r, c] == 0)
                 {
@@ -195,7 +195,7 @@ namespace wellformedfreechoice
                     bool wtloop = true;
                     while (k < rowCount && wtloop != false)
                     {
-                        if (this[k, c] > 0)
+                        if (this[k, c] != 0)
                             wtloop = false;
                         else
                             k++;
@@ -207,15 +207,19 @@ namespace wellformedfreechoice
                 // Columns that have no nonzero pivot are skipped without moving r.
                 if (this[r, c] != 0)
                 {
-                    // The pivot is scaled by 1/pivot and then floored to an integer, so a pivot of
-                    // 1 or -1 stays exact. A pivot of 2 turns the row [2, 3] into [1, 1].
-                    multiplyRow(r, 1 / Convert.ToSingle(this[r, c]), output);
+                    // The pivot row is scaled by the sign of the pivot, so the pivot becomes
+                    // positive and every value stays an exact integer.
+                    multiplyRow(r, Math.Sign(this[r, c]), output);
                     k = 0;
                     while (k <= rowCount - 1)
                     {
                         // Clears column c in every other row, which gives reduced echelon form.
-                        if (k != r)
-                            AddRows(k, r, -this[k, c], output);
+                        if (k != r && this[k, c] != 0)
+                        {
+                            int a = this[k, c];
+                            multiplyRow(k, this[r, c], output);
+                            AddRows(k, r, -a, output);
+                        }
                         k++;
                     }
                     r++;
@@ -429,27 +433,28 @@ namespace wellformedfreechoice
         public bool IsPositiveLinearCombination(PNMLNode n, NamedMatrix O, NamedMatrix M)
         {
             // O is normalized in place, so its sign may flip for rowIndex.
-            bool returnThis=true;//false as soon as a positive value is found outside the diagonal
+            bool returnThis=true;//false as soon as a positive value is found outside the node's own column
             int c = 0; //count of non-zero values in the row in the echelon normal form of the matrix
             int c2=0;//loop index
             int rowIndex = M.rowNr(n.Id);
-            // Flips the row so that the diagonal coefficient is positive before the signs are
+            int colIndex = O.colNr(n.Id);
+            // Flips the row so that the node's own coefficient is positive before the signs are
             // checked.
-            if(O[rowIndex,rowIndex] < 0)
+            if(O[rowIndex,colIndex] < 0)
                 O.multiplyRow(rowIndex, -1, null);
             while(c2 < O.Cols && returnThis)
             {
-                if(c2 != rowIndex )
+                if(c2 != colIndex )
                 {
                     returnThis = (O[rowIndex, c2] > 0) ? false : returnThis;
                     if (O[rowIndex, c2] < 0) c++;                                        
                 }
                 c2++;
             }
-            // True only when the diagonal is positive, no other coefficient is positive, and at
+            // True only when the node's own coefficient is positive, no other coefficient is positive, and at
             // least one other coefficient is negative. For example, [-1, 1, -2] becomes [1, -1, 2]
             // after the flip and fails, while [1, -1, -1] passes.
-            return (returnThis && O[rowIndex, rowIndex] > 0 && c> 0);
+            return (returnThis && O[rowIndex, colIndex] > 0 && c> 0);
         }
 
         /// <summary>
