@@ -49,15 +49,16 @@ namespace wellformedfreechoice
                 {
                     
                     // Every producer of p is connected directly to every output place of t, and
-                    // p's marking is added to each output place, once for each input arc of p.
+                    // p's marking is added to each output place once.
                     foreach (PNMLTransPlaceArc inArc in preP.InputArcs)
                     {
                         foreach (PNMLTransPlaceArc outArc in tran.OutputArcs)
                         {
                             sel.Add( PNMLConnectHereWithType.Connect(outArc.placeNode, inArc.transNode, "outflow").Arcs.One );
-                            outArc.placeNode.MyPlace.Marking.AddBag(preP.Marking);
                         }
                     }
+                    foreach (PNMLTransPlaceArc outArc in tran.OutputArcs)
+                        outArc.placeNode.MyPlace.Marking.AddBag(preP.Marking);
                     //delete inarcs.
                     foreach (PNMLArc arc in preP.ConnectingArcs)
                         sel.Remove(arc);
