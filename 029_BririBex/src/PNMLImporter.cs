@@ -51,7 +51,7 @@ namespace BririBex
             // 
             // ofdPnml
             // 
-            this.ofdPnml.Filter = "Ixdavel IP BPMN (*.bpmn)|*.bpmn|LoLA nets (*.lola)|*.lola|All files|*.*";
+            this.ofdPnml.Filter = "PNML nets (*.pnml;*.epnml)|*.pnml;*.epnml|All files|*.*";
             this.ofdPnml.FilterIndex = 1;
         }
         #endregion
