@@ -248,13 +248,14 @@ Public Class PNMLPrinter
         prPageNumber = prPageNumber + 1
 
         ' A ToPage of 0 or less means no upper limit. With FromPage 2 and ToPage 3, only nets
-        ' 2 and 3 are drawn, but the enumerator still advances past the others.
+        ' 2 and 3 are drawn.
         If prDoc.PrinterSettings.FromPage <= prPageNumber AndAlso _
            (prDoc.PrinterSettings.ToPage <= 0 OrElse prDoc.PrinterSettings.ToPage >= prPageNumber) Then
             printNet(prNetsToPrintEnumerator.Current, e)
         End If
-        ' There are more pages as long as another net remains.
-        e.HasMorePages = prNetsToPrintEnumerator.MoveNext()
+        ' There are more pages as long as ToPage is not reached and another net remains.
+        e.HasMorePages = (prDoc.PrinterSettings.ToPage <= 0 OrElse prDoc.PrinterSettings.ToPage > prPageNumber) _
+            AndAlso prNetsToPrintEnumerator.MoveNext()
     End Sub
 
     ''' <summary>
@@ -315,8 +316,15 @@ Public Class PNMLPrinter
     Private Sub prDoc_BeginPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) _
     Handles prDoc.BeginPrint
 
-        ' The enumeration is reset for every print job, including each preview rendering.
+        ' The enumeration is reset for every print job, including each preview rendering; a chosen
+        ' page range is kept.
+        Dim fromPage As Integer = prDoc.PrinterSettings.FromPage
+        Dim toPage As Integer = prDoc.PrinterSettings.ToPage
         determinePagesToPrint()
+        If prDoc.PrinterSettings.PrintRange = PrintRange.SomePages Then
+            prDoc.PrinterSettings.FromPage = fromPage
+            prDoc.PrinterSettings.ToPage = toPage
+        End If
 
         If Me.prDoc.PrinterSettings.PrintRange = PrintRange.Selection Then
             prDoc.DocumentName = "selection"
@@ -330,6 +338,10 @@ Public Class PNMLPrinter
         End If
 
         prPageNumber = 0
+        ' The nets before FromPage are skipped, so no sheets are emitted for them.
+        While prPageNumber + 1 < prDoc.PrinterSettings.FromPage AndAlso prNetsToPrintEnumerator.MoveNext()
+            prPageNumber += 1
+        End While
     End Sub
 
     Private Sub prDoc_EndPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) _

@@ -323,8 +323,9 @@ namespace BririBex
             printNet(prNetsToPrintEnumerator.Current, e);
                 }
             }
-            // More pages follow while the enumerator can advance to another net.
-            e.HasMorePages = prNetsToPrintEnumerator.MoveNext();
+            // More pages follow while ToPage is not reached and the enumerator can advance to another net.
+            e.HasMorePages = ((prDoc.PrinterSettings.ToPage <= 0) || (prDoc.PrinterSettings.ToPage > prPageNumber))
+                && prNetsToPrintEnumerator.MoveNext();
         }
         private void printNet(PNML.IPNMLNet net, PrintPageEventArgs e)
         {
@@ -358,7 +359,14 @@ namespace BririBex
         {
             /// Set the new enumerator value
 
+            int fromPage = prDoc.PrinterSettings.FromPage;
+            int toPage = prDoc.PrinterSettings.ToPage;
             determinePagesToPrint();
+            if (prDoc.PrinterSettings.PrintRange == PrintRange.SomePages)
+            {
+                prDoc.PrinterSettings.FromPage = fromPage;
+                prDoc.PrinterSettings.ToPage = toPage;
+            }
 
             if (prDoc.PrinterSettings.PrintRange == PrintRange.Selection)
             {
@@ -379,6 +387,9 @@ namespace BririBex
 
             // Set the page number to zero because we are just beginning to print.
             prPageNumber = 0;
+            // Skip the nets before FromPage so no sheets are emitted for them.
+            while (prPageNumber + 1 < prDoc.PrinterSettings.FromPage && prNetsToPrintEnumerator.MoveNext())
+                prPageNumber++;
 
         }
 
