@@ -377,6 +377,11 @@ namespace Velvonix
 			IPNMLs<PNMLRole> toDelete = subject.Roles.Clone();
             string origName, newName;
             PNMLRole role;
+            Hashtable byOrigName = new Hashtable();
+            foreach (PNMLRole r in subject.Roles)
+            {
+                byOrigName[r.Name] = r;
+            }
 			foreach (DataRow dr in dtRoles.Rows)
 			{
                 origName = (string)dr["origname"];
@@ -385,12 +390,13 @@ namespace Velvonix
 				if (origName == string.Empty)
 				{
 					role = subject.ExistingOrNewRoleNamed(newName);
+					toDelete.Remove(role);
 				}
 				else
 				{
 					// Look up by the original name before renaming, or a renamed role would not be
 					// found.
-					role = subject.ExistingOrNewRoleNamed(origName);
+					role = byOrigName.Contains(origName) ? (PNMLRole)byOrigName[origName] : subject.ExistingOrNewRoleNamed(origName);
                     role.Name = newName;
 					toDelete.Remove(role);
 				}
