@@ -92,7 +92,7 @@ namespace Velvonix.UserControls {
 			new PNMLEachElementModifier(new PNMLSetTimedness(true));
 		/// <summary>
 		/// This fallback holds a single transition at the origin with the default node size, in a
-		/// document of its own. It is used on load until a template file is read.
+		/// document of its own. It is used when no template file has been read.
 		/// </summary>
 		private static readonly IPNMLNet defaultTemplate =
 			new PNMLSelection(new PNMLTransition(false, new Point(), PNMLNode.DefaultSize,
@@ -139,8 +139,8 @@ namespace Velvonix.UserControls {
 			dvStencil.Initialize(sel);
 		}
 		private void dvStencil_Load(object sender, System.EventArgs e) {
-			_template = defaultTemplate;
-			dvStencil.Initialize(_template.ContentAsSelection);
+			if (_template == null) _template = defaultTemplate;
+			updateTemplate();
 
 			// Either setting changing rebuilds the stencil through updateTemplate.
 			General.Settings.newPlacesAreCaseSensitive.AddObserver(
