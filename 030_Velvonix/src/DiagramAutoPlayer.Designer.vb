@@ -7,6 +7,7 @@ Partial Class DiagramAutoPlayer
 
   'UserControl overrides dispose to clean up the component list.
   Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+    If disposing AndAlso simulationIsRunning Then _simulation.HaltIfRunningAndWait()
     If disposing Then
       If Not components Is Nothing Then
         components.Dispose()

@@ -29,6 +29,8 @@ namespace Velvonix.UserControls
 
         protected override void Dispose(bool disposing)
         {
+            if (disposing && simulationIsRunning)
+                _simulation.HaltIfRunningAndWait();
             if (disposing && (components != null))
             {
                 components.Dispose();
