@@ -1166,13 +1166,12 @@ namespace Velvonix.UserControls
         protected override void OnDragOver(DragEventArgs e)
         {
             Point position = this.pnmlMousePoint;
-            base.OnDragDrop(e);
+            base.OnDragOver(e);
             if (DragIsJump && dragging.Value) return;
 
             // The selection moves by the change in mouse position in net units between the
             // previous and the current drag-over event.
             this.Selection.Offset(MathByC.Minus(this.pnmlMousePoint, position));
-            base.OnDragOver(e);
             Invalidate();
         }
 
