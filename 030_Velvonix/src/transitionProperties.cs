@@ -612,6 +612,7 @@ namespace Velvonix
 				ucResetterArcEditor.LoadTransitionArcs(mySubject,"reset");
 			}
 			tpSqlData.Hide();
+			tbForm.Text = mySubject.Form;
 			gbForm.Hide();
 			tcPropertyCategories.TabPages.Remove(tpSqlData);
 			tpMcrl2Data.Hide();
