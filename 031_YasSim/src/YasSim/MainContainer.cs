@@ -64,7 +64,7 @@ namespace YasSim {
       var str = "";
       if (scanStringOption(names, ref str, arg)) {
         try {
-          value = Convert.ToDouble(str);
+          value = Convert.ToDouble(str, System.Globalization.CultureInfo.InvariantCulture);
           return true;
         } catch (Exception) { }
       }
@@ -181,7 +181,8 @@ namespace YasSim {
       var doc = PNMLIO.PNMLIO.Import(new XmlTextReader(irdr), null);
       if (doc == null) return;
       // Fields are static and overwritten per file, so stopCriterionMet always reads the game of
-      // the file being simulated; the counters are not reset between files.
+      // the file being simulated; the counters are reset for each file.
+      nrGenerations = 0; nrCompletions = 0; indicateTime_prevByProgress = 0;
       game = new PNMLTokenGame.PNMLGame(doc, new PNMLTimedTaskProcessor(doc.GameState.TransitionMarking));
       game.ConsumptionIsFifo = !nonFifo;
       #region register reporters and possible observers
