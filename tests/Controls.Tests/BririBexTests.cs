@@ -109,8 +109,10 @@ namespace Controls.Tests
         {
             var printer = new PNMLPrinter();
             var doc = Ui.Net();
+            // A page holds a second net, and each net takes a sheet of its own.
+            new PNMLPage(new Point(300, 50), new Size(40, 30), doc);
             Assert.True(printer.CanPrint(new PNMLSelection(doc)), "a printer is set up");
-            PreviewPageInfo[] pages = null;
+            PreviewPageInfo[] pages = null, ranged = null;
             Ui.During(() => printer.Preview(new PNMLSelection(doc)), () =>
             {
                 var f = Ui.OpenForm(_ => true);
@@ -122,10 +124,18 @@ namespace Controls.Tests
                 preview.Document.PrintController = controller;
                 preview.Document.Print();
                 pages = controller.GetPreviewPageInfo();
+                // A range chosen in the print dialog prints only its nets.
+                preview.Document.PrinterSettings.PrintRange = PrintRange.SomePages;
+                preview.Document.PrinterSettings.FromPage = preview.Document.PrinterSettings.ToPage = 2;
+                controller = new PreviewPrintController();
+                preview.Document.PrintController = controller;
+                preview.Document.Print();
+                ranged = controller.GetPreviewPageInfo();
                 f.Close();
                 return true;
             });
-            Assert.Single(pages);
+            Assert.Equal(2, pages.Length);
+            Assert.Single(ranged);
             using (var page = new Bitmap(pages[0].Image))
             {
                 int dark = 0;

@@ -11,7 +11,7 @@ namespace Exporters.Tests
 {
     public class VDXExporterTests
     {
-        /// <summary>p1 -> t -> p2, p2 a store, and a page holding one place.</summary>
+        /// <summary>p1 -> t -> p2, p2 a store, a comment, and a page holding one place.</summary>
         static PNMLDocument SmallNet()
         {
             var doc = new PNMLDocument();
@@ -20,6 +20,7 @@ namespace Exporters.Tests
             var p2 = new PNMLPlace(true, false, new Point(150, 50), new Size(20, 20), doc) { Name = "p2" };
             Connecting.Connect(p1, t);
             Connecting.Connect(t, p2);
+            new PNMLComment(new Point(200, 50), new Size(60, 20), doc) { Description = "note" };
             var page = new PNMLPage(new Point(100, 150), new Size(40, 30), doc) { Name = "sub" };
             new PNMLPlace(false, false, new Point(20, 20), new Size(20, 20), page.net) { Name = "inner" };
             return doc;
@@ -54,6 +55,7 @@ namespace Exporters.Tests
             Assert.Equal("1", master["p2"]);
             Assert.Equal("2", master["t"]);
             Assert.Equal("3", master["sub"]);
+            Assert.Equal("4", shapes.Single(s => s.SelectSingleNode("v:Text", nsm)?.InnerText == "note").GetAttribute("Master"));
             // a store is drawn by the place master, its kind property saying so
             Assert.Equal("store", shapes.Single(s => s.GetAttribute("NameU") == "p2")
                 .SelectSingleNode("v:Prop[v:Label='kind']/v:Value", nsm).InnerText);

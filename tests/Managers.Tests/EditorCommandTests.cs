@@ -31,6 +31,25 @@ namespace PNMLManagers.Tests
             reduction.Apply(doc.ContentAsSelection);
             Assert.Matches("^" + expected + "$", Nets.Arcs(doc));
         }
+
+        [Fact]
+        public void ReductionsKeepTheBehaviourOfTheNet()
+        {
+            // A place's tokens go once to each output place, however many transitions feed it.
+            var doc = new PNMLDocument();
+            var nodes = Nets.Build(doc, "ta>p1* tb>p1 p1>t1 t1>p2");
+            new PNMLEditor().Of("Desel/Esparza abstraction").Apply(doc.ContentAsSelection);
+            Assert.Equal("ta>p2 tb>p2", Nets.Arcs(doc));
+            Assert.Equal(1, ((PNMLPlace)nodes["p2"]).Marking.Count);
+
+            // A pair with an inhibitor arc is not fused; another pair is.
+            doc = new PNMLDocument();
+            nodes = Nets.Build(doc, "p0>t0 t0>p1 p1>t1 t1>p2 p3>t3 t3>p4 p4>t4 t4>p5 tx");
+            PNMLModifiers.PNMLConnectHereWithType.Connect(nodes["p1"], nodes["tx"], "inhibitor");
+            new PNMLEditor().Of("fusion of series transitions").Apply(doc.ContentAsSelection);
+            Assert.Contains("p1>t1", Nets.Arcs(doc));
+            Assert.DoesNotContain("p4>t4", Nets.Arcs(doc));
+        }
     }
 
     /// <summary>Synthesis commands applied to one selected node: arcs, then the numbers of places

@@ -76,6 +76,14 @@ namespace Modifiers.Tests
             Assert.Equal(new Point(50, 30), arc.SupportPoints[1]);
             Assert.False(snap.Applies(sel));
             Assert.False(new PNMLSnapNodesToGrid(null, null).Applies(sel));
+
+            // Snapped alone, a node takes the near support point of its selected arc along.
+            p1.Center = new Point(11, 9);
+            arc.SupportPoints[1] = new Point(55, 35);
+            var fine = new Grid(Size.Empty, new Size(10, 10), new Size(1, 1));
+            new PNMLSnapNodesToGrid(() => fine, null).Apply(Sel(p1, arc));
+            Assert.Equal(new Point(10, 10), p1.Center);
+            Assert.Equal(new Point(54, 36), arc.SupportPoints[1]);
         }
 
         [Fact]

@@ -117,11 +117,13 @@ namespace Modifiers.Tests
             var a = new PNMLPort(new Point(0, 0), S, doc);
             var b = new PNMLPort(new Point(100, 0), S, doc);
             a.net.P(0, 0, "a"); b.net.P(0, 0, "b");
-            var sel = Sel(b);
+            // The menu leaves the primary port in the selection.
+            var sel = Sel(a, b);
             var merge = new PNMLConditionalOrModifier(new PNMLMergePorts(() => a), new PNMLMergeNodes(() => a));
             Assert.True(merge.Applies(sel));
             merge.Apply(sel);
             Assert.True(b.Deleted);
+            Assert.False(a.Deleted);
             Assert.Equal(new[] { "a", "b" }, a.net.place.L().Select(p => p.Name));
         }
 

@@ -50,6 +50,28 @@ namespace PNML.Tests
         }
 
         [Fact]
+        public void FiringWeightAndActorsComeBackWhereACommaIsTheDecimalSeparator()
+        {
+            var doc = SmallNet();
+            doc.ContentAsSelection.Transitions.L().Single().Weight = 2.5;
+            doc.ExistingOrNewRoleNamed("clerk").AddActor("ann");
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                var back = PNMLIO.PNMLIO.Import(PNMLIO.PNMLIO.XmlStringReader(Write(doc), true));
+                Assert.Equal(2.5, back.ContentAsSelection.Transitions.L().Single().Weight);
+                var actors = new System.Collections.Generic.List<string>();
+                foreach (IPNMLActor actor in back.Roles.One.Actors) actors.Add(actor.Name);
+                Assert.Equal(new[] { "ann" }, actors);
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+            }
+        }
+
+        [Fact]
         public void ImportFileReadsAWrittenFile()
         {
             var path = Path.Combine(Path.GetTempPath(), "pnmlio-test.pnml");

@@ -19,7 +19,7 @@ namespace TokenGame.Tests
         }
 
         /// <summary>Runs YasSim in the folder of net.pnml; returns stdout and stderr.</summary>
-        internal static Tuple<string, string> Run(string args)
+        internal static Tuple<string, string> Run(string args, string lang = null)
         {
             var exe = Path.Combine(Path.GetDirectoryName(typeof(YasSimTests).Assembly.Location), "YasSim.exe");
             var psi = new ProcessStartInfo("mono", "\"" + exe + "\" " + args)
@@ -30,6 +30,7 @@ namespace TokenGame.Tests
                 RedirectStandardError = true,
             };
             psi.EnvironmentVariables["MONO_IOMAP"] = "all";
+            if (lang != null) psi.EnvironmentVariables["LANG"] = lang;
             using (var proc = Process.Start(psi))
             {
                 var err = proc.StandardError.ReadToEndAsync();
@@ -90,6 +91,13 @@ namespace TokenGame.Tests
             var cases = rows(Run(limit + " ./net.pnml").Item1, "cases");
             Assert.Equal(nrCases, cases.Count);
             Assert.Equal(lastStart, cases.Max(r => num(r["start time"])));
+            // A time written with a dot means the same where a comma is the decimal separator.
+            if (limit == "/t=5")
+                Assert.Equal(nrCases, rows(Run("/t=5.0 ./net.pnml", "de_DE.UTF-8").Item1, "cases").Count);
+            // Each file gets the limit anew.
+            var twice = Run(limit + " ./net.pnml ./net.pnml").Item1.Split(new[] { "<yassim>" }, StringSplitOptions.RemoveEmptyEntries);
+            Assert.All(twice, output => Assert.Equal(nrCases, rows("<yassim>" + output, "cases").Count));
+            Assert.Equal(2, twice.Length);
         }
 
         [Theory]

@@ -132,9 +132,12 @@ namespace Velvonix.Tests
                 Editor.Answering<RoleEditorForm>(() => panel.Apply("edit roles"), f =>
                 {
                     var roles = table(f, "dtRoles");
-                    var row = roles.NewRow();
-                    row["rolename"] = "clerk";
-                    roles.Rows.Add(row);
+                    foreach (var name in new[] { "clerk", "officer" })
+                    {
+                        var row = roles.NewRow();
+                        row["rolename"] = name;
+                        roles.Rows.Add(row);
+                    }
                     Editor.All(f).OfType<Button>().Single(b => b.Text == "OK").PerformClick();
                 });
                 var doc = editor.SelectionCopy().Net.Document;
@@ -149,6 +152,20 @@ namespace Velvonix.Tests
                 });
                 foreach (PNMLTransition t in editor.SelectionCopy().Net.Document.AllTransitions())
                     Assert.Equal("clerk", t.PossibleRoles.One.Name);
+
+                // The grid keeps names unique, so clerk takes officer's name only after officer is renamed.
+                Editor.Answering<RoleEditorForm>(() => panel.Apply("edit roles"), f =>
+                {
+                    var rows = table(f, "dtRoles").Rows.Cast<System.Data.DataRow>().ToList();
+                    rows.Single(r => (string)r["rolename"] == "officer")["rolename"] = "boss";
+                    rows.Single(r => (string)r["rolename"] == "clerk")["rolename"] = "officer";
+                    Editor.All(f).OfType<Button>().Single(b => b.Text == "OK").PerformClick();
+                });
+                var names = new List<string>();
+                foreach (PNMLRole r in editor.SelectionCopy().Net.Document.Roles) names.Add(r.Name);
+                Assert.Equal(new[] { "boss", "officer" }, names.OrderBy(n => n));
+                foreach (PNMLTransition t in editor.SelectionCopy().Net.Document.AllTransitions())
+                    Assert.Equal("officer", t.PossibleRoles.One.Name);
             });
         }
 

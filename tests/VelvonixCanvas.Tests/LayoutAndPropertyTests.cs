@@ -108,9 +108,15 @@ namespace Velvonix.Tests
         {
             WithNet(new Point(50, 50), new Point(100, 50), new Point(150, 50), (panel, editor, node) =>
             {
+                // node gives copies: the form, which no box shows, is set on the shown net's transition.
+                var shown = (IPNMLSelection)typeof(BririBex.UserControls.DiagramViewer)
+                    .GetProperty("Selection", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(editor);
+                var t = Canvas.List(shown.Net.ContentAsSelection).OfType<PNMLTransition>().Single();
+                t.Form = "invoice";
                 Editor.Answering<transitionProperties>(() => DoubleClick(editor, 100, 50), f =>
                     Ok(f, "tbName", c => c.Text = "task"));
-                Assert.NotNull(node("task"));
+                Assert.Equal("task", t.Name);
+                Assert.Equal("invoice", t.Form);
 
                 Editor.Answering<arcProperties>(() => DoubleClick(editor, 75, 50), f =>
                     Ok(f, "nudTokensConsumed", c => ((NumericUpDown)c).Value = 2));
