@@ -645,8 +645,8 @@ namespace PNML
 				PNMLBag<PNMLRefOrPlace> B = new PNMLBag<PNMLRefOrPlace>();
 				foreach (PNMLTransPlaceArc a in ConnectingArcs) 
 				{
-					// Sums tokens consumed over all arcs to each node; non-consuming arcs still
-					// create an entry with count 0.
+					// Sums tokens consumed over all arcs to each node; a total of 0 keeps no entry
+					// (PNMLBag.SetCount).
 					B.SetCount(a.placeNode, B.Count(a.placeNode) + a.NrTokensConsumed );
 				}
 				return B;

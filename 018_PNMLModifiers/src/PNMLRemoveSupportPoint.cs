@@ -28,8 +28,8 @@ namespace PNMLModifiers
         {
             if (!(elem is PNMLArc))
                 return false;
-            // The provider returns an index; index 0 is treated as nothing to remove, so the first
-            // support point is never removed.
+            // The provider returns a 1-based index of a support point; 0 means that no support
+            // point was hit.
             return _supportPointer(elem as PNMLArc) > 0;
         }
 
