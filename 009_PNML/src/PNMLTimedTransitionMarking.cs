@@ -232,9 +232,9 @@ namespace PNML
                 get
                 {
                     PNMLs<PNMLTransition> result = new PNMLs<PNMLTransition>();
-                    foreach (PNMLTransitionMarking jjj in _transitionMarkingsByTime.Values)
+                    foreach (PNMLTransitionMarking transitionMarking in _transitionMarkingsByTime.Values)
                     {
-                        foreach (PNMLTransition t in jjj)
+                        foreach (PNMLTransition t in transitionMarking)
                         {
                             result.Add(t);
                         }

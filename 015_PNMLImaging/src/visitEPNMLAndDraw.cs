@@ -132,27 +132,27 @@ namespace PNMLImaging {
                 /// subtracted. Consumed 3 and produced 1 show as consumed 2 and produced 0.
                 /// </summary>
                 static int nrConsumedShown(PNMLArc arc) {
-                        int romultokens1 = arc.NrTokensConsumed;
+                        int shownCount = arc.NrTokensConsumed;
                         if (arc is PNMLTransPlaceArc) {
                                 if (!Features.DrawBiflows.Value) {
                                         if (PNMLTransPlaceArc.IsDirectedChannelType(arc.FullType)) {
-                                                romultokens1 -= Math.Min(arc.NrTokensConsumed, arc.NrTokensProduced);
+                                                shownCount -= Math.Min(arc.NrTokensConsumed, arc.NrTokensProduced);
                                         }
                                 }
                         }
-                        return romultokens1;
+                        return shownCount;
                 }
 
                 static int nrProducedShown(PNMLArc arc) {
-                        int romultokens1 = arc.NrTokensProduced;
+                        int shownCount = arc.NrTokensProduced;
                         if (arc is PNMLTransPlaceArc) {
                                 if (!Features.DrawBiflows.Value) {
                                         if (PNMLTransPlaceArc.IsDirectedChannelType(arc.FullType)) {
-                                                romultokens1 -= Math.Min(arc.NrTokensConsumed, arc.NrTokensProduced);
+                                                shownCount -= Math.Min(arc.NrTokensConsumed, arc.NrTokensProduced);
                                         }
                                 }
                         }
-                        return romultokens1;
+                        return shownCount;
                 }
                 static bool _isVisible(PNMLArc elem) {
                         switch (elem.FullType) {
@@ -257,16 +257,16 @@ namespace PNMLImaging {
                         // pixel so the widened path still has an extent.
                         if (pts[0].Equals(pts[pts.Length - 1]))
                                 pts[0].X += 1;
-                        GraphicsPath gray = new GraphicsPath();
+                        GraphicsPath arcPath = new GraphicsPath();
                         if (Features.DrawArcsAsSplines.Value)
-                                addPathWithBends(gray, pts);
+                                addPathWithBends(arcPath, pts);
                         else
-                                gray.AddLines(pts);
-                        Pen redPen = new Pen(Color.Black, HitTolerance);
-                        gray.Widen(redPen);
+                                arcPath.AddLines(pts);
+                        Pen hitPen = new Pen(Color.Black, HitTolerance);
+                        arcPath.Widen(hitPen);
 
-                        Region gListOfArcSegments = new System.Drawing.Region(gray);
-                        return gListOfArcSegments.IsVisible(rect);
+                        Region hitRegion = new System.Drawing.Region(arcPath);
+                        return hitRegion.IsVisible(rect);
                 }
                 /// <summary>
                 /// Returns the index of the nearest polyline segment within HitTolerance, or -1
@@ -520,8 +520,8 @@ namespace PNMLImaging {
                         PointF[] rc = new PointF[arc.SupportPoints.Count + nrExtra];
                         rc[0] = MathByC.ToF(SourceAttachmentPoint(arc));
                         if (twoExtra) {
-                                PointF soure = rc[0];
-                                PointF sourceShift = new PointF(soure.X - arc.sourceNode.cX, soure.Y - arc.sourceNode.cY);
+                                PointF sourcePoint = rc[0];
+                                PointF sourceShift = new PointF(sourcePoint.X - arc.sourceNode.cX, sourcePoint.Y - arc.sourceNode.cY);
                                 double shiftLength =
                                         Math.Sqrt(Math.Pow(sourceShift.X, 2) + Math.Pow(sourceShift.Y, 2));
                                 // The extra point lies CurvePointDistance pixels beyond the
@@ -530,10 +530,10 @@ namespace PNMLImaging {
                                 // rc[1] is (113,50). When the attachment point is the centre
                                 // itself there is no direction, so the point repeats the end.
                                 if (shiftLength == 0.0)
-                                        rc[1] = soure;
+                                        rc[1] = sourcePoint;
                                 else
-                                        rc[1] = new PointF(soure.X + (Convert.ToSingle(CurvePointDistance * sourceShift.X / shiftLength)),
-                                                soure.Y + (Convert.ToSingle(CurvePointDistance * sourceShift.Y / shiftLength)));
+                                        rc[1] = new PointF(sourcePoint.X + (Convert.ToSingle(CurvePointDistance * sourceShift.X / shiftLength)),
+                                                sourcePoint.Y + (Convert.ToSingle(CurvePointDistance * sourceShift.Y / shiftLength)));
                         }
                         // SupportPoints is read with indexes 1..Count here, and in
                         // HitSupportPoint. With twoExtra they shift one slot to make room for the
@@ -550,18 +550,18 @@ namespace PNMLImaging {
                         }
                         rc[rc.Length - 1] = MathByC.ToF(TargetAttachmentPoint(arc));
                         if (twoExtra) {
-                                PointF cylin = rc[rc.Length - 1];
-                                PointF cylinShift = new PointF(cylin.X - arc.targetNode.cX, cylin.Y - arc.targetNode.cY);
+                                PointF targetPoint = rc[rc.Length - 1];
+                                PointF targetShift = new PointF(targetPoint.X - arc.targetNode.cX, targetPoint.Y - arc.targetNode.cY);
                                 double shiftLength =
-                                        Math.Sqrt(Math.Pow(cylinShift.X, 2) + Math.Pow(cylinShift.Y, 2));
+                                        Math.Sqrt(Math.Pow(targetShift.X, 2) + Math.Pow(targetShift.Y, 2));
                                 // Mirrors the source side: the point before the last lies
                                 // CurvePointDistance pixels outward from the target attachment
                                 // point, or on it when that point is the target centre.
                                 if (shiftLength == 0.0)
-                                        rc[rc.Length - 2] = cylin;
+                                        rc[rc.Length - 2] = targetPoint;
                                 else
-                                        rc[rc.Length - 2] = new PointF(cylin.X + (Convert.ToSingle(CurvePointDistance * cylinShift.X / shiftLength)),
-                                                cylin.Y + (Convert.ToSingle(CurvePointDistance * cylinShift.Y / shiftLength)));
+                                        rc[rc.Length - 2] = new PointF(targetPoint.X + (Convert.ToSingle(CurvePointDistance * targetShift.X / shiftLength)),
+                                                targetPoint.Y + (Convert.ToSingle(CurvePointDistance * targetShift.Y / shiftLength)));
                         }
                         for (int i = 1; i <= rc.Length - 1; i++) {
                                 // make lines straight

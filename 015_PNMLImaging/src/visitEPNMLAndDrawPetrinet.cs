@@ -147,9 +147,9 @@ namespace PNMLImaging
                 // Any unrecognised arc type, including null, shows "s".
                 default: label = "s"; break;
             }
-            System.Drawing.Font bolldFont = new System.Drawing.Font(RegularFont, System.Drawing.FontStyle.Bold);
-            Canvas.DrawString(bolldFont, textX, textY, label, Canvas.DefaultFillColor, format);
-            bolldFont.Dispose();
+            System.Drawing.Font boldFont = new System.Drawing.Font(RegularFont, System.Drawing.FontStyle.Bold);
+            Canvas.DrawString(boldFont, textX, textY, label, Canvas.DefaultFillColor, format);
+            boldFont.Dispose();
             // Token count is taken from the referenced place's marking, not from the reference
             // node itself.
             drawTokens(refPlace, refPlace.MyPlace.Marking.Count, style);

@@ -38,24 +38,24 @@ namespace PNMLModifiers
                 var patterns = interactionPatternBlocks(blocksGE1TR);
                 if (patterns.Domain.IsEmpty) return ret;
                 //---------------------------------------------------------
-                IPNMLs<PNMLPlace> changed;
+                IPNMLs<PNMLPlace> sharedPlaces;
                 // Repeats until stable: a block stays only if it has both shared and private
                 // interface places, and removing a block can unshare places of others.
                 for (;;)
                 {
                     // Converse maps each place to the blocks that have it as an interface place;
                     // more than one block means the place is shared.
-                    var niofsIP = patterns.Converse();
-                    changed = new PNMLs<PNMLPlace>();
+                    var blocksByPlace = patterns.Converse();
+                    sharedPlaces = new PNMLs<PNMLPlace>();
                     var toberemoved = new PNMLs<PNMLBlock>();
-                    foreach (var i in niofsIP.Domain)
-                        if (!niofsIP.Of(i).IsSingleton)
-                            changed.Add(i);
+                    foreach (var i in blocksByPlace.Domain)
+                        if (!blocksByPlace.Of(i).IsSingleton)
+                            sharedPlaces.Add(i);
                     foreach (var b in patterns.Domain)
                     {
                         int c1 = 0, c2 = 0;
                         foreach (var p in patterns.Of(b))
-                            if (changed.Contains(p)) c1++;
+                            if (sharedPlaces.Contains(p)) c1++;
                             else c2++;
                         // All-shared or all-private blocks are dropped; for example, places {p,q}
                         // both shared give c1=2, c2=0 and drop the block.
@@ -69,7 +69,7 @@ namespace PNMLModifiers
                 // A pattern needs at least two blocks, so a single remaining block yields an empty
                 // result.
                 if (!patterns.Domain.IsEmpty && !patterns.Domain.IsSingleton)
-                    ret.SetOf(changed, (IPNMLMapping<PNMLBlock, IPNMLs<PNMLPlace>>) patterns);
+                    ret.SetOf(sharedPlaces, (IPNMLMapping<PNMLBlock, IPNMLs<PNMLPlace>>) patterns);
                 return ret;
             }
         }

@@ -484,7 +484,7 @@ namespace PNMLTokenGame
 				return null;
 			}
 			// This consumption marking occurs in two phases, 1) uncased tokens, 2) tokens of tokenCase
-            var consComplaint = new PNMLPlaceMarking();
+            var consumptionMarking = new PNMLPlaceMarking();
             // Holds per place how many tokens are still missing after the uncased pass. A count of
             // zero leaves the place out of the bag, so an empty bag means every debit was met.
             var place2nrUnsatisfied = new PNMLBag<PNMLPlace>();
@@ -497,7 +497,7 @@ namespace PNMLTokenGame
                 {
                     if( toCo.tokenCase == null)
                     {
-                        consComplaint[place].Add( toCo );
+                        consumptionMarking[place].Add( toCo );
                         // The pre-decrement stops at exactly the debit. A debit of 2 with 3
                         // uncased tokens takes 2 and leaves 0 missing.
                         if( --nrUnsatisfied == 0)
@@ -510,14 +510,14 @@ namespace PNMLTokenGame
 
             // No compromise needed, solution ready
             if( place2nrUnsatisfied.IsEmpty)
-                return consComplaint;
+                return consumptionMarking;
 
             // Without a tokenCase, the remainder can't be satisfied
             if( tokenCase == null)
                 return null;
 
             // Second cut, take tokens of tokenCase
-            var nextGenCons = new PNMLPlaceMarking();
+            var casedConsumption = new PNMLPlaceMarking();
             foreach( PNMLPlace place in place2nrUnsatisfied)
             {
                 int nrUnsatisfied = place2nrUnsatisfied.Count(place);
@@ -528,7 +528,7 @@ namespace PNMLTokenGame
                     // never mixes two different cases, though uncased tokens may accompany either.
                     if( toCo.tokenCase == tokenCase )
                     {
-                        nextGenCons[place].Add( toCo );
+                        casedConsumption[place].Add( toCo );
                         // Unlike the first pass the decrement sits outside the test. The zero
                         // check that follows runs after every token, so it also stops right away
                         // once the count is met.
@@ -544,18 +544,18 @@ namespace PNMLTokenGame
                 {
                     // All-or-nothing: one short place discards the whole cased remainder, and the
                     // method returns null instead of a partial marking.
-                    nextGenCons = null;
+                    casedConsumption = null;
                     break;
                 }
             }
 
-            if( nextGenCons != null )
+            if( casedConsumption != null )
             {
                 // Merge suitable elements into existing marking
-                foreach( PNMLPlace place in nextGenCons )
-                    consComplaint[place].AddBag( nextGenCons[place] );
+                foreach( PNMLPlace place in casedConsumption )
+                    consumptionMarking[place].AddBag( casedConsumption[place] );
 
-                return consComplaint;
+                return consumptionMarking;
             }
 
             return null;
@@ -652,8 +652,8 @@ namespace PNMLTokenGame
                         // Tried only when no cased task was offered. An emitter's uncased task is
                         // tagged with the case it would create, so the caller sees the case in
                         // advance.
-                        PNMLPlaceMarking antiXo = consumptionFor(trans,null);
-                        if( antiXo != null )
+                        PNMLPlaceMarking uncasedConsumption = consumptionFor(trans,null);
+                        if( uncasedConsumption != null )
                         {
                             if( trans.IsEmitter )
                                 result.Add( new PNMLTask(trans, NextEmitterCase( trans)));

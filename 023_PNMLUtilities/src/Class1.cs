@@ -1838,13 +1838,13 @@ namespace PNMLUtilities
 			// it references directly from its own folder (the product's, not the framework's) are counted.
 			Assembly thisAssembly = Assembly.GetEntryAssembly();
 			rval.Add(thisAssembly);
-			foreach (AssemblyName thisAsems in thisAssembly.GetReferencedAssemblies())
+			foreach (AssemblyName referencedName in thisAssembly.GetReferencedAssemblies())
 			{
 				try
 				{
-					var thatAssem = Assembly.Load(thisAsems);
-					if (Path.GetDirectoryName(thatAssem.Location) == Path.GetDirectoryName(thisAssembly.Location))
-						rval.Add(thatAssem);
+					var referencedAssembly = Assembly.Load(referencedName);
+					if (Path.GetDirectoryName(referencedAssembly.Location) == Path.GetDirectoryName(thisAssembly.Location))
+						rval.Add(referencedAssembly);
 				}
 				catch (ReflectionTypeLoadException e)
 				{

@@ -192,11 +192,11 @@ namespace wellformedfreechoice
                 if (this[r, c] == 0)
                 {
                     k = r + 1;
-                    bool wtloop = true;
-                    while (k < rowCount && wtloop != false)
+                    bool searching = true;
+                    while (k < rowCount && searching != false)
                     {
                         if (this[k, c] != 0)
-                            wtloop = false;
+                            searching = false;
                         else
                             k++;
                     }
@@ -398,14 +398,14 @@ namespace wellformedfreechoice
             {
                 int j = 0;
                 int limit = Cols;
-                bool ltodo = true;
-                for (; j < limit && ltodo != false; j++)
+                bool allZero = true;
+                for (; j < limit && allZero != false; j++)
                 {
                     if (this[i, j] != 0)
-                        ltodo = false;
+                        allZero = false;
                 }
                 // if true, no transition changes the token count of the place.
-                if (ltodo)
+                if (allZero)
                 {
                     PNMLPlace onezeroplace;
                     onezeroplace = (PNMLPlace)selection.Net.Document.

@@ -1579,13 +1579,13 @@ namespace Velvonix {
 			int vi = 0;
 			// Missing files are collected first and removed afterwards, because the list is
 			// enumerated while it is checked.
-			StringCollection brokens = new StringCollection();
+			StringCollection missingFiles = new StringCollection();
 			foreach(string f in _mruInputDocuments) {
 				try {
-					if (!File.Exists(f)) brokens.Add(f);
+					if (!File.Exists(f)) missingFiles.Add(f);
 				} catch (Exception) {}
 			}
-			foreach(string f in brokens) _mruInputDocuments.RemoveIfPresent(f);
+			foreach(string f in missingFiles) _mruInputDocuments.RemoveIfPresent(f);
 			foreach(string f in _mruInputDocuments) {
 
 				MenuItem mi = mis[vi];

@@ -76,9 +76,9 @@ namespace Velvonix.UserControls
 		/// which contains additional ContextMenus
 		/// </summary>
 		private	void myInitialize(){
-			MenuItem mItem100 = new MenuItem();
-			mItem100.RadioCheck = true;
-			mItem100.Text = "100 %";
+			MenuItem presetTemplate = new MenuItem();
+			presetTemplate.RadioCheck = true;
+			presetTemplate.Text = "100 %";
 			// The template item is only cloned and is never added to the menu.
 			this.MenuItems.Clear();
 
@@ -87,14 +87,14 @@ namespace Velvonix.UserControls
 			foreach(float zoomValue in zoomValues) 
 			{
 				zV = zoomValue;
-				mi = mItem100.CloneMenu();
+				mi = presetTemplate.CloneMenu();
 				// Example: 1.5 gives "150 %".
 				mi.Text = zV*100 + " %";
 				this.MenuItems.Add(mi);
 				// Floats widened to double are stored, so a value set from the menu matches its
 				// own entry exactly in setChecked.
 				_mi2zv.Add(mi, zV);
-				mi.Click += new EventHandler(mi100_Click);
+				mi.Click += new EventHandler(miZoomPreset_Click);
 			}
 			this.Zoom.AddObserver(new PNMLUtilities.ObserverDelegate(adjustZoom));
 			setChecked();
@@ -145,7 +145,7 @@ namespace Velvonix.UserControls
 			setChecked();
 		}
 
-		private void mi100_Click(object sender, EventArgs e)
+		private void miZoomPreset_Click(object sender, EventArgs e)
 		{
 			MenuItem mi = (MenuItem)sender;
 			// A sender that has no dictionary entry leaves the zoom unchanged.

@@ -15,8 +15,8 @@ namespace PNML.Collections
 	{
 	  get
 	  {
-		PNMLReferencePlace oneThenotHereThen = One;
-		return (oneThenotHereThen == null) ? null : oneThenotHereThen.Arc;
+		PNMLReferencePlace first = One;
+		return (first == null) ? null : first.Arc;
 	  }
 	}
 

@@ -15,12 +15,12 @@ namespace PNML.Collections
     private class PNMLTransitionWithNonemptyMarkingEnumerator : IPNMLEnumerator<PNMLTransition>
     {
       private readonly PNMLTransitionMarking _tm;
-      private readonly IEnumerator _tEmumerator;
+      private readonly IEnumerator _tEnumerator;
 
       public PNMLTransitionWithNonemptyMarkingEnumerator(PNMLTransitionMarking tm)
       {
         _tm = tm;
-        _tEmumerator = _tm._trans2jobs.GetEnumerator();
+        _tEnumerator = _tm._trans2jobs.GetEnumerator();
       }
 
       public PNMLTransition Current
@@ -28,15 +28,15 @@ namespace PNML.Collections
         get
         {
           return (PNMLTransition)
-            ((DictionaryEntry)_tEmumerator.Current).Key;
+            ((DictionaryEntry)_tEnumerator.Current).Key;
         }
       }
 
       public bool MoveNext()
       {
-        while (_tEmumerator.MoveNext())
+        while (_tEnumerator.MoveNext())
         {
-          if (!((PNMLBag<PNMLJob>)(((DictionaryEntry)_tEmumerator.Current).Value)).IsEmpty)
+          if (!((PNMLBag<PNMLJob>)(((DictionaryEntry)_tEnumerator.Current).Value)).IsEmpty)
             return true;
         }
         return false;
@@ -44,7 +44,7 @@ namespace PNML.Collections
 
       public void Reset()
       {
-        _tEmumerator.Reset();
+        _tEnumerator.Reset();
       }
     }
 

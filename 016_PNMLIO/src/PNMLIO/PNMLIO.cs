@@ -83,9 +83,9 @@ namespace PNMLIO
             {
                 // Peek returns -1 at end of input, which ends the loop on empty or all-whitespace
                 // text.
-                int citr = rdr.Peek();
-                if (citr == -1) break;
-                if (!Char.IsWhiteSpace(Convert.ToChar(citr)))
+                int nextChar = rdr.Peek();
+                if (nextChar == -1) break;
+                if (!Char.IsWhiteSpace(Convert.ToChar(nextChar)))
                     break;
                 rdr.Read();
             }

@@ -40,17 +40,17 @@ namespace PNMLReductions.Berthelot
 				place.InhibitorBag.IsEmpty &&
 				place.ResetBag.IsEmpty)
 			{
-				IPNMLBagRO<PNMLTransition> thisbag = place.PreDerefBag;
-				pPrebags.Add(place, thisbag);
-				IPNMLBagRO<PNMLTransition> thisbag1 = place.PostDerefBag;
-				pPostbags.Add(place, thisbag1);
+				IPNMLBagRO<PNMLTransition> preBag = place.PreDerefBag;
+				pPrebags.Add(place, preBag);
+				IPNMLBagRO<PNMLTransition> postBag = place.PostDerefBag;
+				pPostbags.Add(place, postBag);
 				foreach (PNMLPlace p in earlierplaces)
 				{
 					// Places are treated as parallel only when both bags are equal, so arc weights
 					// count. For example, weights 1 and 2 from the same transition make the places
 					// differ.
-					if (thisbag.Equals(pPrebags[p]) &&
-						thisbag1.Equals(pPostbags[p]))
+					if (preBag.Equals(pPrebags[p]) &&
+						postBag.Equals(pPostbags[p]))
 					{
 						equalTo = p;
 						if (stopAfterFirst) return equalTo;

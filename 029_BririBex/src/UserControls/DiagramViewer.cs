@@ -219,15 +219,15 @@ namespace BririBex.UserControls
             set {
                 // Clamped to [1/256, 256] before comparing, so a request of 1000 stores 256 and a
                 // repeated over-range request changes nothing.
-                var snewv = Math.Max(Math.Min(value, maxScale), minScale);
-                if (_scale.Equals(snewv)) {
+                var clampedScale = Math.Max(Math.Min(value, maxScale), minScale);
+                if (_scale.Equals(clampedScale)) {
                     return;
                 }
                 // The centre must be read before the scale changes, because centerAsPnml is
                 // computed through the scale. Reapplying it afterwards zooms about the view centre
                 // instead of the left-top corner.
                 var c = centerAsPnml;
-                _scale = snewv;
+                _scale = clampedScale;
                 centerAsPnml = c;
                 Invalidate();
                 if (DiagramScaleChangedEvent != null) {

@@ -491,8 +491,8 @@ namespace Velvonix.UserControls
             if (!(this.Selection.IsResizable)) return;
             Rectangle boundingBox = this.Selection.BoundingBox;
             if (boundingBox.Size.IsEmpty) return;
-            Pen blackPen = new Pen(Color.Green, 1);
-            g.DrawRectangle(blackPen, boundingBox);
+            Pen boxPen = new Pen(Color.Green, 1);
+            g.DrawRectangle(boxPen, boundingBox);
             RectangleByC box = new RectangleByC(boundingBox);
             RectangleByC corner;
             foreach (RectangleHit handleNo in HitTesting.RectangleHits)
@@ -506,7 +506,7 @@ namespace Velvonix.UserControls
                 corner = box.Handle(handleNo, 3);
                 g.FillRectangle(new SolidBrush(Color.White),
                              corner.ToRectangle);
-                g.DrawRectangle(blackPen, corner.ToRectangle);              
+                g.DrawRectangle(boxPen, corner.ToRectangle);              
 
             }
         }

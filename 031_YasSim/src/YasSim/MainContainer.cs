@@ -177,8 +177,8 @@ namespace YasSim {
       return result;
     }
 
-    static void readAndSimulate(TextReader irdr) {
-      var doc = PNMLIO.PNMLIO.Import(new XmlTextReader(irdr), null);
+    static void readAndSimulate(TextReader inputReader) {
+      var doc = PNMLIO.PNMLIO.Import(new XmlTextReader(inputReader), null);
       if (doc == null) return;
       // Fields are static and overwritten per file, so stopCriterionMet always reads the game of
       // the file being simulated; the counters are reset for each file.
