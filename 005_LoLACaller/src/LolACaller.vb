@@ -20,8 +20,7 @@ Public Class LolACaller
 
 	Public Shared Function getAnalysis(ByVal doc As PNMLDocument) As String
 		Dim lolaString As String = getLoLAString(doc)
-		Dim res As String = callLoLA(lolaString)
-		Return res
+		Return callLoLA(lolaString)
 	End Function
 
 	Public Shared Function callLoLA(ByVal lolastring As String) As String

@@ -45,8 +45,7 @@ namespace PNML
 	{
 		get
 		{
-			PNMLs<PNMLElement> result = new PNMLs<PNMLElement>();
-			return result;
+			return new PNMLs<PNMLElement>();
 		}
 	}
 

@@ -341,9 +341,8 @@ namespace PNML
             public IMap2Double AllocatedRoleTime(double now)
             {
                 IMap2Double result = new Map2Double(0);
-                foreach (double inProductionTime in ProductionTimes)
+                foreach (double jobProductionTime in ProductionTimes)
                 {
-                    double jobProductionTime = (double)inProductionTime;
                     foreach (PNMLTransition t in item(jobProductionTime))
                     {
                         foreach (PNMLJob job in item(jobProductionTime).JobsFor(t))

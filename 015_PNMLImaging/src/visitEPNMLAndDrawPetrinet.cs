@@ -17,8 +17,8 @@ namespace PNMLImaging
         /// A new value on every read; shadows sit 3 pixels right and 3 pixels down from the shape
         /// they follow.
         /// </summary>
-        protected static System.Drawing.Size shadowOffset { get { System.Drawing.Size shadOff = new System.Drawing.Size(3, 3); return shadOff; } }
-        protected static System.Drawing.Color shadowFill { get { System.Drawing.Color fill = System.Drawing.Color.LightGray; return fill; } }
+        protected static System.Drawing.Size shadowOffset { get { return new System.Drawing.Size(3, 3); } }
+        protected static System.Drawing.Color shadowFill { get { return System.Drawing.Color.LightGray; } }
 
         private readonly System.Drawing.StringFormat drawCenteredString_centered = new System.Drawing.StringFormat();
         #region constructors

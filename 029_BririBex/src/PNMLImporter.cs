@@ -125,8 +125,7 @@ namespace BririBex
                     case ".pnml":
                     case ".epnml" :
                         {
-                            PNMLDocument doc = PNMLIO.PNMLIO.ImportFile(filename);
-                            return doc ;
+                            return PNMLIO.PNMLIO.ImportFile(filename);
                         }
                 }
             }

@@ -82,18 +82,16 @@ namespace Velvonix.UserControls
 			// The template item is only cloned and is never added to the menu.
 			this.MenuItems.Clear();
 
-			float zV;
 			MenuItem mi;
 			foreach(float zoomValue in zoomValues) 
 			{
-				zV = zoomValue;
 				mi = presetTemplate.CloneMenu();
 				// Example: 1.5 gives "150 %".
-				mi.Text = zV*100 + " %";
+				mi.Text = zoomValue*100 + " %";
 				this.MenuItems.Add(mi);
 				// Floats widened to double are stored, so a value set from the menu matches its
 				// own entry exactly in setChecked.
-				_mi2zv.Add(mi, zV);
+				_mi2zv.Add(mi, zoomValue);
 				mi.Click += new EventHandler(miZoomPreset_Click);
 			}
 			this.Zoom.AddObserver(new PNMLUtilities.ObserverDelegate(adjustZoom));
@@ -161,12 +159,10 @@ namespace Velvonix.UserControls
 			// Picks the smallest preset above the current zoom. At 50 or above the sentinel
 			// survives and the zoom stays as it is.
 			float newValue = float.MaxValue;
-			float zV;
 			foreach(float zoomValue in zoomValues) 
 			{
-				zV = zoomValue;
-				if(zV>this.Zoom.Value && zV<newValue)
-					newValue = zV;
+				if(zoomValue>this.Zoom.Value && zoomValue<newValue)
+					newValue = zoomValue;
 			}
 			if (newValue != float.MaxValue)
 				this.Zoom.Value = newValue;
@@ -180,12 +176,10 @@ namespace Velvonix.UserControls
 			// Picks the largest preset below the current zoom. At 0.02 or below the zoom stays as
 			// it is.
 			float newValue = float.MinValue;
-			float zV;
 			foreach(float zoomValue in zoomValues) 
 			{
-				zV = zoomValue;
-				if (zV<this.Zoom.Value && zV>newValue)
-					newValue = zV;
+				if (zoomValue<this.Zoom.Value && zoomValue>newValue)
+					newValue = zoomValue;
 			}
 			if (newValue != float.MinValue)
 				this.Zoom.Value = newValue;

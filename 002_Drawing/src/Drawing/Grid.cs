@@ -70,8 +70,7 @@ public Rectangle Snapped(Rectangle rect, HitTesting.RectangleHit where) {
         rb = Snapped(rb);
         break;
       default:
-        int h = HitTesting.Horizontally(where);
-        switch (h) {
+        switch (HitTesting.Horizontally(where)) {
           case -1: lt = hSnapped(lt); break;
           case 1: rb = hSnapped(rb); break; }
         switch (HitTesting.Vertically(where)) {
@@ -86,20 +85,20 @@ public Rectangle Snapped(Rectangle rect, HitTesting.RectangleHit where) {
       // A positive diff means the nearest line lies inside the rectangle, so one spacing is
       // subtracted to push the edge outward. A left edge beyond snapDistance stays where it is.
       int diffX = diffToGrid(lt.X, Size.Width, Offset.Width,
-        (int)SnapDistance.Width);
+        SnapDistance.Width);
       if (diffX > 0)
         diffX -= Size.Width;
       int diffY = diffToGrid(lt.Y, Size.Height, Offset.Height,
-        (int)SnapDistance.Height);
+        SnapDistance.Height);
       if (diffY > 0)
         diffY -= Size.Height;
       int diffX2 = diffToGrid(rb.X, Size.Width, Offset.Width,
-        (int)SnapDistance.Width);
+        SnapDistance.Width);
       // The same rule mirrored: right and bottom edges only move outward.
       if (diffX2 < 0)
         diffX2 += Size.Width;
       int diffY2 = diffToGrid(rb.Y, Size.Height, Offset.Height,
-        (int)SnapDistance.Height);
+        SnapDistance.Height);
       if (diffY2 < 0)
         diffY2 += Size.Height;
       lt = new Point(lt.X+diffX, lt.Y+diffY);

@@ -158,8 +158,7 @@ namespace PNMLIO
         public static XmlTextWriter XmlStringWriter(StringBuilder content)
         {
             // No indentation is set here, unlike the file writer, so string output is unformatted.
-            var writer = new XmlTextWriter(new StringWriter(content));
-            return writer;
+            return new XmlTextWriter(new StringWriter(content));
         }
     }
 }

@@ -247,7 +247,7 @@ Namespace UserControls
                 pcontrols.Add(c)
             Next
             For Each c As Control In tab_controls
-                CType(c, IDisposable).Dispose()
+                c.Dispose()
             Next
         End Sub
 
@@ -410,7 +410,7 @@ Namespace UserControls
                 Return
             End If
             parentTC.Controls.Remove(_selectedTab)
-            CType(_selectedTab, IDisposable).Dispose()
+            _selectedTab.Dispose()
             Dim oldPane As Control = parentTC.Parent
             If TypeOf oldPane Is TilingTabControl Then
                 CType(oldPane, TilingTabControl).deleteIfEmptyChild()
