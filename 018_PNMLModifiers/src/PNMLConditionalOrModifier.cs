@@ -3,7 +3,6 @@ using PNML.Collections;
 
 namespace PNMLModifiers
 {
-  /// <!-- revised. -->
   public class PNMLConditionalOrModifier
     : PNMLCompositeModifier
   {

@@ -4,7 +4,6 @@ using PNMLUtilities;
 
 namespace PNMLModifiers
 {
-  /// <!-- revised. -->
   public class PNMLDelete :  PNMLModifier
   {
     [PNMLFactoryParameter(1)]

@@ -5,7 +5,6 @@ using DR = System.Drawing.Drawing2D;
 
 namespace PNMLModifiers
 {
-    /// <!-- revised. -->
     /// <summary>
     /// arbitrary matrix A with (1,1,0),(0,0,1) as eigen-vectors
     /// that is must have a zero as last element in the first two rows.

@@ -6,7 +6,6 @@ using PNMLUtilities;
 
 namespace PNMLModifiers
 {
-    /// <!-- revised. -->
     public class PNMLSnapNodesToGrid : PNMLGridBasedModifier
     {
         private readonly RectangleHitProvider

@@ -3,7 +3,6 @@ using PNML;
 using PNML.Collections;
 
 namespace PNMLModifiers {
-  /// <!-- revised. -->
   public class PNMLUntilSameSelectionModifier
     : PNMLCompositeModifier {
 

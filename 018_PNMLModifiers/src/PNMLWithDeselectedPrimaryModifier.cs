@@ -3,7 +3,6 @@ using PNML.Collections;
 using PNMLUtilities;
 
 namespace PNMLModifiers {
-  /// <!-- revised. -->
   public class PNMLWithDeselectedPrimaryModifier
     : PNMLModifierWithPrimarySelector {
 

@@ -76,7 +76,6 @@ Public Class AutoGameViewSwitch
     ''' Initializes the user control
     ''' </summary>
     ''' <remarks>Called by the constructor
-    ''' <RequiredImplementation ID="R0048"></RequiredImplementation>
     ''' </remarks>
     Private Sub myInitialize()
         'initializes the viewingreport flag

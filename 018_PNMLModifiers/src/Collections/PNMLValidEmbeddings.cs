@@ -5,7 +5,6 @@ using PNMLUtilities;
 
 namespace PNMLModifiers.Collections
 {
-  /// <!-- revised. -->
   public class PNMLValidEmbeddings
     : PNMLs<PNMLEmbedding>
   {
