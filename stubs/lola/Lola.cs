@@ -1,4 +1,4 @@
-// Stand-in for LoLA, the outside Petri-net model checker that 005_LoLACaller runs as
+// Stand-in for LoLA, the outside Petri-net model checker that LoLACaller runs as
 // "dll-bin/lola.exe -P" (for 020's DeadlockGenerator). Only the dead-state search is offered.
 //
 // Reads a place/transition net in LoLA text from standard input:
