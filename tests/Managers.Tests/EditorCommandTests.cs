@@ -49,6 +49,17 @@ namespace PNMLManagers.Tests
             new PNMLEditor().Of("fusion of series transitions").Apply(doc.ContentAsSelection);
             Assert.Contains("p1>t1", Nets.Arcs(doc));
             Assert.DoesNotContain("p4>t4", Nets.Arcs(doc));
+
+            // A place beside one whose arcs weigh 2 is found implicit: the weights stay whole numbers.
+            doc = new PNMLDocument();
+            nodes = Nets.Build(doc, "t0>p3 p3>t1 t0>p1 p1>t1");
+            foreach (PNMLTransPlaceArc arc in nodes["p3"].ConnectingArcs)
+            {
+                arc.SetNrTokensProduced(arc.NrTokensProduced * 2);
+                arc.SetNrTokensConsumed(arc.NrTokensConsumed * 2);
+            }
+            var dependent = Nets.L(new wellformedfreechoice.IncidenceMatrix(doc.ContentAsSelection).giveDependentPlaces());
+            Assert.Contains(nodes["p1"], dependent);
         }
     }
 

@@ -77,6 +77,14 @@ namespace PNML.Tests
             Assert.Equal(3, p.Marking.Count);
             Assert.Equal(2, p.Marking.Cased(c1).Count);
             Assert.Same(c2, p.Marking.SomeTokenWithCase(c2).tokenCase);
+
+            // A place made case sensitive after it got tokens has them cleared with the other cased ones.
+            var q = new PNMLPlace(false, false, new Point(50, 0), new Size(20, 20), doc);
+            q.Marking.Add(new PNMLTokenContent());
+            q.IsCaseSensitive = true;
+            doc.GameState.PlaceMarking.ClearCased();
+            Assert.True(p.Marking.IsEmpty);
+            Assert.True(q.Marking.IsEmpty);
         }
 
         class FixedDraw : IUniform01RandomGenerator
