@@ -46,13 +46,9 @@ namespace PNML {
                         t.Weight = trans.OutputWeight(a.placeNode);
                         break;
                     case "biflow":
+                        // Both an input and an output: linked as an input, then as an output.
                         Connecting.Connect(a.placeNode, place, "outflow");
-                        var before2 = place.Postset;
-                        Connecting.Connect(a.placeNode, place, "inflow");
-                        PNMLTransition t2 = null;
-                        foreach (PNMLTransition x in place.Postset) if (!before2.Contains(x)) t2 = x;
-                        t2.Weight = trans.OutputWeight(a.placeNode);
-                        break;
+                        goto case "outflow";
                 }
             }
 

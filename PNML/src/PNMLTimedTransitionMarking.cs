@@ -72,11 +72,6 @@ namespace PNML
                     private readonly PNMLTimedTransitionMarking _ttm;
                     private readonly PNMLTransition _trans;
 
-                    public PNMLTimeEnumerator(PNMLTimedTransitionMarking ttm)
-                    {
-                        _timeEnumerator = ttm._transitionMarkingsByTime.Keys.GetEnumerator();
-                    }
-
                     public PNMLTimeEnumerator(PNMLTimedTransitionMarking ttm, PNMLTransition trans)
                     {
                         _timeEnumerator = ttm._transitionMarkingsByTime.Keys.GetEnumerator();
