@@ -79,9 +79,11 @@ Public Class FiringSequence : Implements Xml.Serialization.IXmlSerializable
         Dim v As New Xml.Schema.ValidationEventHandler(AddressOf recordSchemaValidityEvent)
         ' Any failure to read or compile the schema is swallowed here.
         Try
-            Dim fsReader As New Xml.XmlTextReader(PNMLUtilities.Installation.FullPathToFile("XMLSchema\FiringSequence.xsd"))
-            _schema = Xml.Schema.XmlSchema.Read(fsReader, v)
+            Using fsReader As New Xml.XmlTextReader(PNMLUtilities.Installation.FullPathToFile("XMLSchema\FiringSequence.xsd"))
+                _schema = Xml.Schema.XmlSchema.Read(fsReader, v)
+            End Using
             _schema.Compile(v)
+            If _nrErrorsInLastSchema > 0 Then _schema = Nothing
         Catch ex As Exception
             _schema = Nothing
         End Try
@@ -254,6 +256,7 @@ Public Class FiringSequence : Implements Xml.Serialization.IXmlSerializable
     ''''''''''''''''''''''''
     Public Sub Clear()
         ' Removes every firing but keeps the root element.
+        _halfFiringIdx = -1
         Dim fsqNode As Xml.XmlNode = _xmlDoc.SelectSingleNode("/" & fsqPrefix & "firingSequence", _nsMgr)
         If fsqNode Is Nothing Then Return
         With fsqNode
@@ -310,9 +313,9 @@ Public Class FiringSequence : Implements Xml.Serialization.IXmlSerializable
             processingTime = Convert.ToDouble(getSingleValue(firingNode, "../@after", "0"))
         Catch frmt As FormatException
         End Try
-        ' Name includes any prefix, so only unprefixed consume and produce elements are
-        ' recognised.
-        cp = firingNode.Name
+        ' LocalName ignores any prefix, so prefixed and unprefixed consume and produce elements
+        ' are recognised.
+        cp = firingNode.LocalName
         Select Case cp
             Case "consume" : isConsume = True 'Consuming
             Case "produce" : isConsume = False 'Producing
