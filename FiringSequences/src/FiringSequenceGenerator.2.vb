@@ -4,6 +4,6 @@ Namespace FiringSequences
     ''' <summary>
     ''' A base implementation of IFiringSequenceGenerator
     ''' </summary>
-    Public MustInherit Class FiringSequenceGenerator : Implements IFiringSequenceGenerator
+    Partial Public MustInherit Class FiringSequenceGenerator : Implements IFiringSequenceGenerator
     End Class
 End Namespace
