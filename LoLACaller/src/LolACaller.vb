@@ -25,7 +25,7 @@ Public Class LolACaller
 
 	Public Shared Function callLoLA(ByVal lolastring As String) As String
 
-		Dim proc As New Process
+		Using proc As New Process
 		Dim output As String = Nothing
 
 		With proc.StartInfo
@@ -47,11 +47,17 @@ Public Class LolACaller
 			output = proc.StandardOutput.ReadToEnd()
 			proc.WaitForExit()
 		Catch ex As Exception
+			Try
+				If Not proc.HasExited Then proc.Kill()
+			Catch
+			End Try
+			Throw
 		End Try
 		If output Is Nothing Then
-			output = proc.StandardOutput.ReadToEnd()
+			output = String.Empty
 		End If
 		Return output
+		End Using
 	End Function
 
 
