@@ -27,6 +27,7 @@ Private Function appDomain_AssemblyResolve(ByVal sender As Object, ByVal args As
     if [short].EndsWith(".resources") then return nothing
 
     Dim path as String = system.IO.Path.Combine(_directory, [short] & ".dll")
+    if not System.IO.File.Exists(path) then return nothing
     
     return system.Reflection.Assembly.LoadFile(path)
 End Function
@@ -41,11 +42,14 @@ Public Function CollectExtensions as Extension()
     Dim exception as Exception
     
     for each f in files
-        ' A DLL that is not a .NET assembly makes LoadFile throw, and that exception leaves this
-        ' method.
-        assm = System.Reflection.assembly.LoadFile(f)
+        ' A DLL that is not a .NET assembly makes LoadFile throw; such a file is skipped.
+        try
+            assm = System.Reflection.assembly.LoadFile(f)
+        catch badImage as System.BadImageFormatException
+            assm = Nothing
+        end try
         ' Skips the assembly that defines Extension itself.
-        if not assm.Equals(System.Reflection.Assembly.GetExecutingAssembly()) then
+        if assm IsNot Nothing AndAlso not assm.Equals(System.Reflection.Assembly.GetExecutingAssembly()) then
         ' Reset per file, so a library whose types cannot be listed contributes nothing rather
         ' than the previous file's types.
         types = New System.Type(-1){}            
