@@ -13,6 +13,7 @@ Namespace NBmEps
         Private _callingThread As Thread
         Private _finished As Boolean = False
         Private _started As Boolean = False
+        Private _lock As New Object
 
 
         ''' <summary>
@@ -35,14 +36,14 @@ Namespace NBmEps
                 _outputBuilder.Append(txt & Environment.NewLine)
             Loop
 
-            ' Set before the resume, so a later Output call returns at once instead of suspending.
-            _finished = True
+            ' Set before the pulse, so a later Output call returns at once instead of waiting.
+            SyncLock _lock
+                _finished = True
 
-            ' Wakes the thread that Output suspended while reading was unfinished; if Output was
-            ' not waiting, there is nothing to resume.
-            If Not _callingThread Is Nothing Then
-                _callingThread.Resume()
-            End If
+                ' Wakes the thread that Output left waiting while reading was unfinished; if Output was
+                ' not waiting, the pulse has no effect.
+                Monitor.PulseAll(_lock)
+            End SyncLock
         End Sub
 
         Private Sub read()
@@ -66,10 +67,14 @@ Namespace NBmEps
                 ' empty string rather than waiting.
                 If Not _started Then Return ""
 
-                If Not _finished Then
-                    _callingThread = Thread.CurrentThread
-                    _callingThread.Suspend()
-                End If
+                SyncLock _lock
+                    If Not _finished Then
+                        _callingThread = Thread.CurrentThread
+                        Do While Not _finished
+                            Monitor.Wait(_lock)
+                        Loop
+                    End If
+                End SyncLock
                 Return _outputBuilder.ToString
             End Get
         End Property
