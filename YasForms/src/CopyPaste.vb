@@ -28,9 +28,9 @@ Public Module CopyPaste
             PNMLIO.PNMLIO.Export(doc, PNMLIO.PNMLIO.XmlStringWriter(stringBuilder), Nothing)
 #Enable Warning BC42104
         Catch exc As Exception
+            Return Nothing
         End Try
-        ' Also reached after a failed export; the text set is whatever the builder holds, possibly
-        ' empty.
+        ' Only reached after a successful export; the text set is the exported XML.
         dObj.SetData(XmlDataFormat.Name, False, stringBuilder.ToString)
         Return dObj
     End Function
