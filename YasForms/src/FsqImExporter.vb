@@ -87,7 +87,12 @@ Public Class FsqImExporter
 
         ' Read a firing sequence from the file
         Dim fs As New FiringSequence()
-        fs.ReadXml(xmlFileReader(ofdfsq.FileName))
+        Dim xmlr As Xml.XmlTextReader = xmlFileReader(ofdfsq.FileName)
+        Try
+            fs.ReadXml(xmlr)
+        Finally
+            xmlr.Close()
+        End Try
         Return fs
 
     End Function
