@@ -169,7 +169,8 @@ protected IPNMLSelectionRO Selection
             {
                 // saveCurrentNetAsImage closes the stream itself and reports its own errors,
                 // returning false rather than throwing.
-                saveCurrentNetAsImage(_sel, fs, fileFormat, true, _asUmlAd);
+                if (!saveCurrentNetAsImage(_sel, fs, fileFormat, true, _asUmlAd))
+                    return false;
             }
             catch
             {
@@ -230,8 +231,8 @@ protected IPNMLSelectionRO Selection
                 {
                     // Scale is passed on to the imager, so 2.0 asks for a picture drawn at twice
                     // the diagram size.
-                    Metafile mf = Imager.MetaFileWithNet(sel.Net, asUmlAd, this.Scale);
-                    writeMetafile(mf, output);
+                    using (Metafile mf = Imager.MetaFileWithNet(sel.Net, asUmlAd, this.Scale))
+                        writeMetafile(mf, output);
                     // Unlike the bitmap branch, the stream is closed only on success; after an
                     // exception it stays open.
                     output.Close();
@@ -246,8 +247,8 @@ protected IPNMLSelectionRO Selection
             {
                 try
                 {
-                    Bitmap image = Imager.BitmapWithNet(sel.Net, asUmlAd, this.Scale);
-                    image.Save(output, imgFmt);
+                    using (Bitmap image = Imager.BitmapWithNet(sel.Net, asUmlAd, this.Scale))
+                        image.Save(output, imgFmt);
                 }
                 catch (System.Exception et)
                 {

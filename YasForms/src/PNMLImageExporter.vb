@@ -164,7 +164,9 @@ Public Class PNMLImageExporter
             End If
 
             ' Third, we write the image:
-            saveCurrentNetAsImage(sel, outFile, imgFmt, useColor, asUmlAd)
+            If Not saveCurrentNetAsImage(sel, outFile, imgFmt, useColor, asUmlAd) Then
+                Return False
+            End If
         Catch
             MessageBox.Show("Cannot save image " + filename, "Error saving image", MessageBoxButtons.OK)
             Return False
@@ -219,8 +221,9 @@ Public Class PNMLImageExporter
         ' Utilities.Eps.
         If imgFmt Is ImageFormat.Emf Then
             Try
-                Dim mf As Metafile = PNMLImaging.Imager.MetaFileWithNet(sel.Net, asUmlAd, Scale)
-                writeMetafile(mf, output)
+                Using mf As Metafile = PNMLImaging.Imager.MetaFileWithNet(sel.Net, asUmlAd, Scale)
+                    writeMetafile(mf, output)
+                End Using
                 output.Close()
             Catch ex As Exception
                 MessageBox.Show("export failed: " + ex.Message, "Exporting to EMF ...")
@@ -228,8 +231,9 @@ Public Class PNMLImageExporter
             End Try
         ElseIf imgFmt Is PNMLImaging.Utilities.Eps Then
             Try
-                Dim bm As Bitmap = PNMLImaging.Imager.BitmapWithNet(sel.Net, asUmlAd, Scale)
-                NBmEps.BitmapExporter.ToEPS(bm, output, useColor)
+                Using bm As Bitmap = PNMLImaging.Imager.BitmapWithNet(sel.Net, asUmlAd, Scale)
+                    NBmEps.BitmapExporter.ToEPS(bm, output, useColor)
+                End Using
             Catch beEx As NBmEps.BitmapExporterException
                 MessageBox.Show("export failed: " + beEx.Message, "Exporting to Encapsulated PostScript ...")
                 Return False
@@ -238,8 +242,9 @@ Public Class PNMLImageExporter
             End Try
         Else ' either BMP, GIF, ICO, JPEG, PNG, TIFF (or others, eventually)
             Try
-                Dim bm As Bitmap = PNMLImaging.Imager.BitmapWithNet(sel.Net, asUmlAd, Scale)
-                bm.Save(output, imgFmt)
+                Using bm As Bitmap = PNMLImaging.Imager.BitmapWithNet(sel.Net, asUmlAd, Scale)
+                    bm.Save(output, imgFmt)
+                End Using
             Catch ex As Exception
                 MessageBox.Show("export failed: " + ex.Message, "Exporting to " + imgFmt.ToString())
                 Return False
