@@ -125,8 +125,9 @@ Public Class PNMLImporter
             Select Case IO.Path.GetExtension(filename).ToLower()
                 Case ".bpmn", ".bpm"
                     If canImportBPMN Then
-                        Dim xmlImporter As System.Xml.XmlTextReader = PNMLIO.PNMLIO.XmlFileReader(filename, True)
-                        result = PNMLIO.PNMLIO.Import(bpmn2pnmlTranslator.Translate(xmlImporter), Nothing)
+                        Using xmlImporter As System.Xml.XmlTextReader = PNMLIO.PNMLIO.XmlFileReader(filename, True)
+                            result = PNMLIO.PNMLIO.Import(bpmn2pnmlTranslator.Translate(xmlImporter), Nothing)
+                        End Using
                     Else
                         GoTo ExitPoint
                     End If

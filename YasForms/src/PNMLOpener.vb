@@ -96,8 +96,9 @@ Public Class PNMLOpener
         If filename = "" OrElse File.Exists(filename) = False Then
             Return Nothing
         End If
+        Dim r As XmlTextReader = Nothing
         Try
-            Dim r As XmlTextReader = XmlFileReader(filename, True)
+            r = XmlFileReader(filename, True)
             Dim doc As PNML.PNMLDocument = Import(r, Nothing)
             If doc Is Nothing = False Then
                 ' We associate a document with a file path, so the user can save
@@ -108,6 +109,10 @@ Public Class PNMLOpener
             Return doc
         Catch ex As System.Exception
             ' Failed to load the document.
+        Finally
+            If Not r Is Nothing Then
+                r.Close()
+            End If
         End Try
         Return Nothing
     End Function

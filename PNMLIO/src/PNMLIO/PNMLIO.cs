@@ -51,10 +51,16 @@ namespace PNMLIO
             IPNMLExtensionSerializer extSerializer)
         {
             var pdr = new PNMLDocumentSerializer(errorHandler, extSerializer);
-            pdr.ReadXml(reader);
-            // The reader is closed here even though the caller created it; do not reuse it
-            // afterwards.
-            reader.Close();
+            try
+            {
+                pdr.ReadXml(reader);
+            }
+            finally
+            {
+                // The reader is closed here, also after a failed read, even though the caller
+                // created it; do not reuse it afterwards.
+                reader.Close();
+            }
             return pdr.Document;
         }
         public static void Export(PNMLDocument doc, XmlWriter writer, IPNMLExtensionSerializer extSerializer = null)
