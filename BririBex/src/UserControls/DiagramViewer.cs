@@ -542,6 +542,7 @@ namespace BririBex.UserControls
                     g.DrawLine(p, x, rect.Top, x, rect.Bottom);
                 }
             }
+            p.Dispose();
         }
 
         public System.Drawing.Color SelectionColor {

@@ -334,6 +334,7 @@ Partial Public Class DiagramViewer
                 g.DrawLine(gridPen, i, rect.Top, i, rect.Bottom)
             Next i
         End If
+        gridPen.Dispose()
     End Sub
 
     Public Property SelectionColor() As Color
