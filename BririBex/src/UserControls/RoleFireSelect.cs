@@ -115,7 +115,9 @@ namespace BririBex.UserControls
 				for(int k = pnDummy.Controls.Count-1; k >= 0; --k)
 					if(pnDummy.Controls[k] is RoleFire)
 					{
+						Control surplus = pnDummy.Controls[k];
 						pnDummy.Controls.RemoveAt(k);
+						surplus.Dispose();
 						break;
 					}
 			}

@@ -71,7 +71,9 @@ Public Class RoleFireSelect
       _roleBoxes.RemoveAt(_roleBoxes.Count - 1)
       For i As Integer = pnDummy.Controls.Count - 1 To 0 Step -1
         If TypeOf pnDummy.Controls(i) Is RoleFire Then
+          Dim oldBox As Control = pnDummy.Controls(i)
           pnDummy.Controls.RemoveAt(i)
+          oldBox.Dispose()
           Exit For
         End If
       Next
