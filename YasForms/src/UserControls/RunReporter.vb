@@ -28,7 +28,12 @@ Public Class RunReporter
     Me.ucCurrentSimulationCounts.CurrentNrCasesCompleted.Value = _completedCasesReporter.Count
   End Sub
 
+  Private _monitoredGame As PNMLGame
+
   Public Sub StartMonitoring(ByVal game As PNMLGame)
+    If Not _monitoredGame Is Nothing Then
+      RemoveHandler _monitoredGame.TimeAdvanced, AddressOf reflectTime
+    End If
     If Not game Is Nothing Then
       ' Removing first keeps repeated calls with the same game from attaching reflectTime twice.
       RemoveHandler game.TimeAdvanced, AddressOf reflectTime
@@ -37,6 +42,7 @@ Public Class RunReporter
     ' unmonitored.
     _gameReporter.Monitor(Nothing)
     emptyReports()
+    _monitoredGame = game
     If game Is Nothing Then Return
     _gameReporter.Monitor(game)
     AddHandler game.TimeAdvanced, AddressOf reflectTime
@@ -164,6 +170,7 @@ Public Class RunReporter
       _latestReportOnResources.DefaultView.Sort = "% busy DESC"
       Return True
     Catch ex As Exception
+      Me.lbWarningNoReport.Text = "The report could not be generated: " & ex.Message
       Return False
     End Try
   End Function
@@ -225,9 +232,9 @@ Public Class RunReporter
         End If
       End If
     Catch ex As Exception
-
+      lbWarningNoReport.Text = "The report could not be shown: " & ex.Message
     End Try
-    ' Placed after the Try so the layout is resumed even when an exception was swallowed.
+    ' Placed after the Try so the layout is resumed even when an exception was caught.
     lbWarningNoReport.ResumeLayout()
 
   End Sub
