@@ -90,14 +90,18 @@ Public Class RunReporterTabbed
     Private Function generateGameReports() As Boolean
         If Not emptyReports() Then Return False
 
-        ' An exception from one reporter is swallowed and skips the reporters after it.
-        Try
-            For Each stat As PNMLTokenGame.IReporter In _reportercontrols
+        ' Every reporter is updated; the first exception from a reporter is passed on afterwards.
+        Dim firstError As Exception = Nothing
+        For Each stat As PNMLTokenGame.IReporter In _reportercontrols
+            Try
                 stat.UpdateReport()
-            Next
-        Catch ex As Exception
-            Return False
-        End Try
+            Catch ex As Exception
+                If firstError Is Nothing Then firstError = ex
+            End Try
+        Next
+        If firstError IsNot Nothing Then
+            Throw New InvalidOperationException("A reporter failed to update its report.", firstError)
+        End If
     End Function
 
     Public ReadOnly Property CanReport() As Boolean
