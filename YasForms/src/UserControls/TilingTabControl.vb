@@ -52,7 +52,7 @@ Namespace UserControls
             End Sub
 
             Private Sub setControlText(ByVal sender As Object, ByVal e As EventArgs)
-                Dim c As Windows.Forms.Control = sender
+                Dim c As Windows.Forms.Control = _ctrl
                 If c.Text <> Me.Text Then
                     c.Text = Me.Text
                 End If
@@ -434,7 +434,35 @@ Namespace UserControls
             If TypeOf e.Control Is TabControl Then
                 AddHandler DirectCast(e.Control, TabControl).ControlRemoved, AddressOf TabControl_ControlRemoved
                 AddHandler DirectCast(e.Control, TabControl).ControlAdded, AddressOf TabControl_ControlAdded
+                For Each page As TabPage In DirectCast(e.Control, TabControl).TabPages
+                    hookPage(DirectCast(e.Control, TabControl), page)
+                Next
             End If
+        End Sub
+
+        Private Sub TilingTabControl_ControlRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles Me.ControlRemoved
+            If TypeOf e.Control Is TabControl Then
+                Dim tc As TabControl = DirectCast(e.Control, TabControl)
+                RemoveHandler tc.ControlRemoved, AddressOf TabControl_ControlRemoved
+                RemoveHandler tc.ControlAdded, AddressOf TabControl_ControlAdded
+                RemoveHandler tc.Click, AddressOf TabControl_GotFocus
+                RemoveHandler tc.SelectedIndexChanged, AddressOf TabControl_GotFocus
+                For Each page As TabPage In tc.TabPages
+                    RemoveHandler page.VisibleChanged, AddressOf TabPage_Selected
+                    RemoveHandler page.Click, AddressOf TabPage_Selected
+                Next
+            End If
+        End Sub
+
+        Private Sub hookPage(ByVal tc As TabControl, ByVal page As Control)
+            RemoveHandler page.VisibleChanged, AddressOf TabPage_Selected
+            RemoveHandler page.Click, AddressOf TabPage_Selected
+            RemoveHandler tc.Click, AddressOf TabControl_GotFocus
+            RemoveHandler tc.SelectedIndexChanged, AddressOf TabControl_GotFocus
+            AddHandler page.VisibleChanged, AddressOf TabPage_Selected
+            AddHandler page.Click, AddressOf TabPage_Selected
+            AddHandler tc.Click, AddressOf TabControl_GotFocus
+            AddHandler tc.SelectedIndexChanged, AddressOf TabControl_GotFocus
         End Sub
 
         Private Sub TabControl_ControlRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs)
@@ -442,6 +470,8 @@ Namespace UserControls
             If selectedTab Is e.Control Then
                 selectedTab = Nothing
             End If
+            RemoveHandler e.Control.VisibleChanged, AddressOf TabPage_Selected
+            RemoveHandler e.Control.Click, AddressOf TabPage_Selected
         End Sub
 
         Private Sub TabControl_ControlAdded(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs)
@@ -454,10 +484,7 @@ Namespace UserControls
             selectedTab = CType(e.Control, TabPage)
 
             ' VisibleChanged tracks tab switches, since a TabControl shows only its selected page.
-            AddHandler e.Control.VisibleChanged, AddressOf TabPage_Selected
-            AddHandler e.Control.Click, AddressOf TabPage_Selected
-            AddHandler e.Control.Parent.Click, AddressOf TabControl_GotFocus
-            AddHandler CType(e.Control.Parent, TabControl).SelectedIndexChanged, AddressOf TabControl_GotFocus
+            hookPage(CType(sender, TabControl), e.Control)
         End Sub
 
         Private Sub TabPage_Selected(ByVal sender As Object, ByVal e As System.EventArgs)
