@@ -14,6 +14,8 @@ namespace BririBex
 				{
 					menuHasVisibleChildren = CorrectSeparatorVisibility(i);
 					i.Visible = menuHasVisibleChildren;
+					if(menuHasVisibleChildren)
+						allSeparatorsAreInvisible = false;
 					result = (result || menuHasVisibleChildren);
 				}
 				else

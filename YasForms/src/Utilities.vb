@@ -20,12 +20,13 @@ Public Module Utilities
         ' This starts as True so that a separator at the top of the menu is hidden.
         Dim previousWasSeparator As Boolean = True
         For Each mi As MenuItem In m.MenuItems
-            ' A submenu is shown only if at least one of its own items ends up visible. It
-            ' does not change previousWasSeparator.
+            ' A submenu is shown only if at least one of its own items ends up visible. A
+            ' visible submenu clears previousWasSeparator.
             If mi.IsParent = True Then
                 ' corrects the items inside it
                 Dim anyMenuItemVisible As Boolean = CorrectSeparatorVisibility(mi)
                 mi.Visible = anyMenuItemVisible
+                If anyMenuItemVisible Then previousWasSeparator = False
                 atLeastOne = atLeastOne OrElse anyMenuItemVisible
             ElseIf mi.Text = "-" Then
                 ' Korrigeer menu -> geen aaneenrijging van scheidingen
