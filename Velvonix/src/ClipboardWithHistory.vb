@@ -36,7 +36,7 @@ Namespace Velvonix
                 Return dataObj2
             End Try
             For Each s As String In dataObj.GetFormats
-                dataObj2.SetData(s, dataObj.GetDataPresent(s))
+                dataObj2.SetData(s, dataObj.GetData(s))
             Next
             Return dataObj2
         End Function
@@ -49,9 +49,9 @@ Namespace Velvonix
                 Catch ex As System.Runtime.InteropServices.ExternalException
                     Return ""
                 End Try
-                ' GetData() automtically triggers a RuntimeMarshalling DragDrop. do not use
+                ' GetData() automtically triggers a RuntimeMarshalling DragDrop. it is called only when text is present
                 If (dataObj.GetDataPresent(DataFormats.Text)) Then
-                    Return dataObj.GetDataPresent(DataFormats.Text).ToString
+                    Return Convert.ToString(dataObj.GetData(DataFormats.Text))
                 Else
                     Return ""
                 End If
