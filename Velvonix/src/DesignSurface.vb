@@ -305,7 +305,9 @@ Partial Friend NotInheritable Class DesignSurface
         ' scroll range.
         If Not ((AutoScrollMinSize.Height = bndsAtZoom.Height AndAlso AutoScrollMinSize.Width = bndsAtZoom.Width)) Then AutoScrollMinSize = New Size(bndsAtZoom.Width, bndsAtZoom.Height)
 
-        g.FillRectangle(New SolidBrush(BackColor), bndsAtZoom)
+        Using bg As New SolidBrush(BackColor)
+            g.FillRectangle(bg, bndsAtZoom)
+        End Using
         Dim p As New Pen(gridColor, gridLineWidth)
         Dim gridThickness As Integer = 1
         If GeneralSettings.gridAround.Value Then gridThickness = 2
@@ -324,6 +326,7 @@ Partial Friend NotInheritable Class DesignSurface
                 g.DrawLine(p, i, startY, i, bndsAtZoom.Height)
             Next i
         End If
+        p.Dispose()
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
@@ -352,6 +355,7 @@ Partial Friend NotInheritable Class DesignSurface
                     If selectionDragging.Value Then
                         Dim brush As New SolidBrush(Color.FromArgb(75, Color.Gray))
                         g.FillRectangle(brush, selectionRectangle)
+                        brush.Dispose()
                     End If
 
                 Case Velvonix.MainForm.e_diagramType.umlActivity
@@ -400,8 +404,8 @@ Partial Friend NotInheritable Class DesignSurface
             End If
         ElseIf (e.Button = MouseButtons.Right) Then
             Dim negativePt As New Point(pt.X - Math.Abs(CInt(Me.AutoScrollPosition.X * zoom)), pt.Y - Math.Abs(CInt(Me.AutoScrollPosition.Y * zoom)))
-            ' The same point goes to the context menu and is stored for support-point insertion.
-            _arcMenuPopupPoint = negativePt 'Used to insert new support point at the right place when arc is selected
+            ' The canvas point is stored for support-point insertion; the context menu gets negativePt.
+            _arcMenuPopupPoint = New Point(e.X, e.Y) 'Used to insert new support point at the right place when arc is selected
             SelectedObjects.Clear()
             If Not (obj Is Nothing) Then SelectedObjects.Add(obj)
             Invalidate()
@@ -573,7 +577,8 @@ Partial Friend NotInheritable Class DesignSurface
     Private Sub activateInManualGameModePickingAnActor(ByVal trans As PNMLTransition, ByVal role As PNMLRole)
         If trans.PossibleRoles.IsEmpty Then Return 'You cannot specify a role for a transition without roles!
         If role Is Nothing Then 'No role imposed, enabled transition for which mere existence of available actor is sufficient
-            activateInManualGameMode(trans, Nothing)
+            activateInManualGameModePickingAnActor(trans)
+            Return
         ElseIf Not trans.PossibleRoles.Contains(role) Then 'If transition does not admit specified role don't waste time!
             Return
         End If
@@ -742,6 +747,7 @@ Partial Friend NotInheritable Class DesignSurface
 
 
     Private Sub DrawObjects(ByVal g As Graphics)
+        Dim sav As IPNMLNetElementEnumerable = Nothing
         Try
             Dim gcp As GraphicsContainer = g.BeginContainer
             If InterfaceModes.InEditMode Then
@@ -754,7 +760,7 @@ Partial Friend NotInheritable Class DesignSurface
                 ' and it is restored after painting.
                 Dim ss As IPNMLNetElementsRO = mainForm.EditState.Selection
 
-                Dim sav As IPNMLNetElementEnumerable = ss.Clone()
+                sav = ss.Clone()
                 mainForm.EditState.Selection.Clear()
 
                 ' In autogame mode nothing is marked as clickable.
@@ -805,6 +811,7 @@ Partial Friend NotInheritable Class DesignSurface
 
                 mainForm.EditState.Selection.Clear()
                 mainForm.EditState.Selection.AddRange(sav) 'Preserve programmer's gesture's editing state
+                sav = Nothing
             End If
 
             g.EndContainer(gcp)
@@ -812,6 +819,11 @@ Partial Friend NotInheritable Class DesignSurface
             'I have no clue how to come around this...
             'It may be happening when drawing members of an enumeration whilst that enumeration is modifying without me noticing (yet, I do not see evidence of that)
         Catch ex As Exception
+        Finally
+            If sav IsNot Nothing Then
+                mainForm.EditState.Selection.Clear()
+                mainForm.EditState.Selection.AddRange(sav)
+            End If
         End Try
 
     End Sub
@@ -1182,12 +1194,13 @@ Partial Friend NotInheritable Class DesignSurface
 
         ' Only text payloads are accepted in DragEnter; the string names the item to create.
         Dim content As String = e.Data.GetData(DataFormats.Text).ToString()
-        Dim pt As Point = canvasToPnml(New Point(e.X, e.Y))
+        Dim pt As New Point(e.X, e.Y)
         pt.Offset(-2, -73)
         ' The X and Y of a drag event are screen coordinates, hence the form's bounds are
         ' subtracted.
         pt.X -= mainForm.Bounds.X
         pt.Y -= mainForm.Bounds.Y
+        pt = canvasToPnml(pt)
 
         ClearSelectedObjects()
 

@@ -830,8 +830,8 @@ namespace Velvonix.UserControls
 
             if (this._draggingToSelect)
             {
-                SolidBrush translucid = new SolidBrush(Color.FromArgb(75, Color.Gray));
-                g.FillRectangle(translucid, this.selectionRectangle);
+                using (SolidBrush translucid = new SolidBrush(Color.FromArgb(75, Color.Gray)))
+                    g.FillRectangle(translucid, this.selectionRectangle);
             }
             else
                 this.drawSelectionBox(g);
