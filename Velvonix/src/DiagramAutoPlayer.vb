@@ -113,7 +113,7 @@ Partial Public Class DiagramAutoPlayer
 
   Private Sub reflectFifoness()
     If Not autoGame Is Nothing Then
-      autoGame.ConsumptionIsFifo = Globals.General.Settings.automaticTokenGameIsNonFifo.Value
+      autoGame.ConsumptionIsFifo = Not Globals.General.Settings.automaticTokenGameIsNonFifo.Value
     End If
   End Sub
 
