@@ -89,8 +89,8 @@ Module Installation
 
     Private ReadOnly Property rebuildTime As DateTime
         Get
-            ' This is evaluated on every call, so the build text shows the current date.
-            Return DateTime.Today
+            ' The last write time of the assembly file stands for the build date.
+            Return File.GetLastWriteTime(Assembly.GetExecutingAssembly.Location)
         End Get
     End Property
 
