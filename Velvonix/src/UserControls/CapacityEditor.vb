@@ -28,7 +28,8 @@ Friend Class CapacityEditor
                 Me.rbCapacityIsUnlimited.Checked = True
             Else
                 Me.rbCapacityIsLimited.Checked = True
-                ' The designer sets no bounds, so only 0 to 100 fits here; larger values throw.
+                ' The designer sets no bounds, so the maximum is raised here when a larger value arrives.
+                If CDec(Value) > Me.nudCapacity.Maximum Then Me.nudCapacity.Maximum = CDec(Value)
                 Me.nudCapacity.Value = CDec(Value)
             End If
         End Set
