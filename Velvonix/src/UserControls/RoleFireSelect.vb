@@ -35,6 +35,7 @@ Partial Friend Class RoleFireSelect
 		Dim fireBox As RoleFire
 		For Each fireBox In _role2box.Values
 			Me.Controls.Remove(fireBox)
+			fireBox.Dispose()
 		Next
 		'clear the list
 		_role2box.Clear()
