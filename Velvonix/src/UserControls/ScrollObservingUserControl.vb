@@ -50,11 +50,7 @@ Public Class ScrollObservingUserControl
         ElseIf m.Msg = WM_VSCROLL Then
             Me.OnScroll(New ScrollEventArgs(ScrollEventArgs.ScrollDirection.Vertical))
         End If
-        Try
-            MyBase.WndProc(m)
-        Catch ex As Exception
-
-        End Try
+        MyBase.WndProc(m)
     End Sub
 End Class
 End Namespace

@@ -21,15 +21,10 @@ Partial Public Class ScrollObservingUserControl
     End Sub
 
     ''' <summary>
-    ''' Scroll is raised after base processing, so handlers see the new position; exceptions from
-    ''' base processing are discarded and the event still fires.
+    ''' Scroll is raised after base processing, so handlers see the new position.
     ''' </summary>
     Protected Overloads Overrides Sub WndProc(ByRef m As Message)
-        Try
-            MyBase.WndProc(m)
-        Catch ex As Exception
-
-        End Try
+        MyBase.WndProc(m)
 
         If m.Msg = WM_HSCROLL Then
             RaiseEvent Scroll(Me, New ScrollEventArgs(ScrollEventArgs.ScrollOrientation.HorizontalScroll))
