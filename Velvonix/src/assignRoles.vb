@@ -31,8 +31,8 @@ Friend Class assignRoles
     ''' addRowForTransition read cells under that same name.
     ''' </summary>
     Private Sub addRoleColumnIfMissing(ByVal role As PNMLRole)
-        If Not dt.Columns.Contains(role.name) Then
-            If Not dgTaskAssignmentTableStyle.GridColumnStyles.Contains(role.name) Then
+        If Not dt.Columns.Contains("role" + role.name) Then
+            If Not dgTaskAssignmentTableStyle.GridColumnStyles.Contains("role" + role.name) Then
                 Dim dgNewColumnStyle As DataGridBoolColumn = New DataGridBoolColumn
                 dgTaskAssignmentTableStyle.GridColumnStyles.Add(dgNewColumnStyle)
                 dgNewColumnStyle.MappingName = "role" + role.name
@@ -68,7 +68,7 @@ Friend Class assignRoles
     ''' Matches by reference, not by name, and returns Nothing when the transition has no row; each
     ''' lookup scans every row.
     ''' </summary>
-    Default Private ReadOnly Property existingRowForTransition(ByVal trans As PNMLTransition) As DataRow
+    Private ReadOnly Property existingRowForTransition(ByVal trans As PNMLTransition) As DataRow
         Get
             For Each d As DataRow In dt.Rows
                 If d("transition") Is trans Then
