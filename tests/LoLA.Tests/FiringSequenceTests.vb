@@ -64,4 +64,16 @@ Public Class FiringSequenceTests
         End While
         Assert.Equal(New String() {t1.Id, t1.Id, t3.Id, t3.Id}, ids)
     End Sub
+
+    <Fact>
+    Public Sub PushAfterClearIsTheCurrentFiring()
+        Dim doc As New PNMLDocument()
+        Dim p1 = Place(doc, 1), p2 = Place(doc, 0)
+        Dim t1 = Transition(doc, p1, p2), t2 = Transition(doc, p2, p1)
+        Dim fsq As New FiringSequence()
+        fsq.Push(t1.Id)
+        fsq.Clear()
+        fsq.Push(t2.Id)
+        Assert.Same(t2, fsq.Current(doc).Transition)
+    End Sub
 End Class

@@ -87,6 +87,9 @@ namespace PNML.Tests
             var path = Path.Combine(Path.GetTempPath(), "pnmlio-bad.pnml");
             File.WriteAllText(path, "<pnml><net id='n'><place id='p'></net>");
             Assert.ThrowsAny<XmlException>(() => PNMLIO.PNMLIO.ImportFile(path));
+            // The failed read leaves the file free, so a corrected net can be saved over it.
+            File.WriteAllText(path, Write(SmallNet()));
+            AssertSameNet(PNMLIO.PNMLIO.ImportFile(path));
         }
 
         [Fact]

@@ -91,6 +91,10 @@ namespace Velvonix.Tests
                 panel.Apply("new");
                 var file = main.Menu.MenuItems.Cast<MenuItem>().Single(m => m.Text == "File");
                 typeof(MenuItem).GetMethod("OnPopup", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(file, new object[] { EventArgs.Empty });
+                var items = file.MenuItems.Cast<MenuItem>().ToList();
+                var mru = items.FindIndex(m => m.IsParent && m.Text.StartsWith("Recent"));
+                // A shown submenu is a visible item, so the separator after it shows too.
+                Assert.True(items[mru].Visible && items[mru + 1].Visible);
                 var recent = file.MenuItems.Cast<MenuItem>().SelectMany(m => m.MenuItems.Cast<MenuItem>())
                     .First(m => m.Visible && m.Text == "net.pnml in " + Path.GetDirectoryName(first));
                 recent.PerformClick();
