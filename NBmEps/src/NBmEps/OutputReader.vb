@@ -10,7 +10,6 @@ Namespace NBmEps
     Public Class OutputReader
         Private _rdr As StreamReader
         Private _outputBuilder As New StringBuilder
-        Private _callingThread As Thread
         Private _finished As Boolean = False
         Private _started As Boolean = False
         Private _lock As New Object
@@ -68,12 +67,9 @@ Namespace NBmEps
                 If Not _started Then Return ""
 
                 SyncLock _lock
-                    If Not _finished Then
-                        _callingThread = Thread.CurrentThread
-                        Do While Not _finished
-                            Monitor.Wait(_lock)
-                        Loop
-                    End If
+                    Do While Not _finished
+                        Monitor.Wait(_lock)
+                    Loop
                 End SyncLock
                 Return _outputBuilder.ToString
             End Get
