@@ -53,9 +53,6 @@ Public Class LolACaller
 			End Try
 			Throw
 		End Try
-		If output Is Nothing Then
-			output = String.Empty
-		End If
 		Return output
 		End Using
 	End Function
