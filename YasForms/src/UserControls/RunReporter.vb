@@ -31,12 +31,9 @@ Public Class RunReporter
   Private _monitoredGame As PNMLGame
 
   Public Sub StartMonitoring(ByVal game As PNMLGame)
+    ' Removing first also keeps repeated calls with the same game from attaching reflectTime twice.
     If Not _monitoredGame Is Nothing Then
       RemoveHandler _monitoredGame.TimeAdvanced, AddressOf reflectTime
-    End If
-    If Not game Is Nothing Then
-      ' Removing first keeps repeated calls with the same game from attaching reflectTime twice.
-      RemoveHandler game.TimeAdvanced, AddressOf reflectTime
     End If
     ' Reports are cleared while nothing is monitored, so a Nothing game leaves the panel empty and
     ' unmonitored.
