@@ -256,7 +256,7 @@ Public Class FiringSequence : Implements Xml.Serialization.IXmlSerializable
     ''''''''''''''''''''''''
     Public Sub Clear()
         ' Removes every firing but keeps the root element.
-        _halfFiringIdx = -1
+        Reset()
         Dim fsqNode As Xml.XmlNode = _xmlDoc.SelectSingleNode("/" & fsqPrefix & "firingSequence", _nsMgr)
         If fsqNode Is Nothing Then Return
         With fsqNode
