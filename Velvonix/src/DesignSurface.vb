@@ -808,10 +808,6 @@ Partial Friend NotInheritable Class DesignSurface
                     _petriNetPainter = New visitEPNMLAndDrawPetrinet(g)
                 End If
                 _petriNetPainter.visitNetWithSelection(mainForm.EditState)
-
-                mainForm.EditState.Selection.Clear()
-                mainForm.EditState.Selection.AddRange(sav) 'Preserve programmer's gesture's editing state
-                sav = Nothing
             End If
 
             g.EndContainer(gcp)
@@ -822,7 +818,7 @@ Partial Friend NotInheritable Class DesignSurface
         Finally
             If sav IsNot Nothing Then
                 mainForm.EditState.Selection.Clear()
-                mainForm.EditState.Selection.AddRange(sav)
+                mainForm.EditState.Selection.AddRange(sav) 'Preserve programmer's gesture's editing state
             End If
         End Try
 
