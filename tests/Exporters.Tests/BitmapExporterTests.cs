@@ -1,6 +1,7 @@
 using System.Drawing;
 using System.IO;
 using System.Text;
+using System.Threading.Tasks;
 using NBmEps;
 using Xunit;
 
@@ -15,7 +16,8 @@ namespace Exporters.Tests
             using (var g = Graphics.FromImage(bmp))
                 g.Clear(Color.Red);
             var output = new MemoryStream();
-            BitmapExporter.ToEPS(bmp, output, true);
+            // The converter reads its input to the end, so the export ends only once it is closed.
+            Assert.True(Task.Run(() => BitmapExporter.ToEPS(bmp, output, true)).Wait(60000));
             var eps = Encoding.UTF8.GetString(output.ToArray());
             Assert.StartsWith("%!PS-Adobe-3.0 EPSF-3.0", eps);
             Assert.Contains("%%BoundingBox: -0 -0 30 20", eps);

@@ -96,9 +96,9 @@ namespace NBmEps
                     }
                     catch (IOException) { }
 
-                    // Input is only closed after the process has exited.
-                    proc.WaitForExit();
+                    // Input is closed before the wait, so the converter sees the end of its input.
                     proc.StandardInput.Close();
+                    proc.WaitForExit();
                     // The writer is flushed but not disposed, so the caller's stream stays open.
                     wtr.Flush();
                 }
