@@ -58,12 +58,11 @@ namespace PNML
                     var arcs = refPlace.ConnectingArcsInclRefs;
                     foreach (var arc in arcs)
                         result = PNMLTransPlaceArc.CombinedTypes(result, arc.FullType);
-
-                    if (result == "none")
-                        result = _combinedOrExplicitType;
-                    else
-                        _combinedOrExplicitType = result;
                 }
+                if (result == "none")
+                    result = _combinedOrExplicitType;
+                else
+                    _combinedOrExplicitType = result;
                 return result;
             }
         }

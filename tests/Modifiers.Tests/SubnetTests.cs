@@ -37,6 +37,15 @@ namespace Modifiers.Tests
         }
 
         [Fact]
+        public void APageArcWithoutInnerArcsTakesTheDefaultInflow()
+        {
+            var doc = new PNMLDocument();
+            var arc = new PNMLPagePlaceArc(new PNMLPage(new Point(100, 0), new Size(40, 30), doc), doc.P(0, 0));
+            Assert.Equal("inflow", arc.FullType);
+            Assert.Equal(1, arc.NrTokensConsumed);
+        }
+
+        [Fact]
         public void ChangeToSubnetsMakesAPageOfEachSelectedTransitionOnly()
         {
             var doc = Chain(out var p1, out var t, out var p2);
