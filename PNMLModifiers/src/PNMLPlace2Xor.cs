@@ -216,11 +216,13 @@ namespace PNMLModifiers
     public override void Apply(IPNMLSelection sel)
     {
       PNMLDocument doc;
-      // The transformed document is built but never attached in place of the current one.
+      // The transformed document is built, and its content takes the place of the current one's.
       doc =
         new PNMLDocumentPlaceToXor(sel.Net.Document);
+      foreach (PNMLNode node in sel.Net.Document.Nodes.Clone()) node.Delete();
+      ((PNMLNet) doc).CopyToUsing(sel.Net.Document, new PNMLBijection<PNMLElement,PNMLElement>());
       sel.Clear();
-      sel.Add(((PNMLNet) doc).Nodes.One);
+      sel.Add(sel.Net.Document.Nodes.One);
       // The selection ends up empty after the transformation.
       sel.Clear();
     }

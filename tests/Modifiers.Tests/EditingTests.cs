@@ -180,6 +180,18 @@ namespace Modifiers.Tests
         }
 
         [Fact]
+        public void Place2XorTurnsABranchingPlaceIntoAnXorWithAPlacePerArc()
+        {
+            var doc = new PNMLDocument();
+            var p = doc.P(100, 0, "p");
+            Arc(doc.T(0, 0), p); Arc(doc.T(0, 100), p); Arc(p, doc.T(200, 0)); Arc(p, doc.T(200, 100));
+            new PNMLPlace2Xor().Apply(doc.ContentAsSelection);
+            Assert.Equal(4, doc.place.Count);
+            Assert.Single(doc.trans.L(), t => t.IsXor && t.Name == "p");
+            Assert.Equal(5, doc.trans.Count);
+        }
+
+        [Fact]
         public void MergeNodesMovesTheArcsOfTheOthersToThePrimary()
         {
             var doc = Chain(out var p1, out var t, out var p2);
