@@ -53,11 +53,13 @@ namespace LoLA.Tests
             Assert.Equal(Shape(doc), Shape(back));
         }
 
-        [Fact]
-        public void ImportLolaReadsPlacesMarkingTransitionsAndWeights()
+        [Theory]
+        [InlineData("\n")]
+        [InlineData("\r")]
+        public void ImportLolaReadsPlacesMarkingTransitionsAndWeights(string newline)
         {
             var doc = PNML2Lola.IO.ImportLola(
-                "PLACE a, b;\nMARKING a: 3;\nTRANSITION t\nCONSUME a: 2;\nPRODUCE b: 1;\n");
+                "PLACE a, b;\nMARKING a: 3;\nTRANSITION t\nCONSUME a: 2;\nPRODUCE b: 1;\n".Replace("\n", newline));
             Assert.Equal(new[] { "a>t:2", "place a 3", "place b 0", "t>b:1", "transition t" }, Shape(doc));
         }
 

@@ -42,9 +42,9 @@ namespace PNML2Lola
 
             PNMLDocument d=new PNMLDocument( );
            
-            // Newlines become spaces so statements are found by ';' alone and keywords by the
-            // first space after them.
-            lolaString=lolaString.Replace(Environment.NewLine," ");
+            // Newlines, whichever the file's line endings, become spaces so statements are found by
+            // ';' alone and keywords by the first space after them.
+            lolaString=lolaString.Replace("\r\n"," ").Replace('\r',' ').Replace('\n',' ');
             int index2 = 0;
 
             // Throws if the text is shorter than five characters; a text not starting with PLACE
