@@ -182,11 +182,11 @@ namespace PNMLIO
       }
       catch (XmlSchemaException)
       {
-        return;
+        throw;
       }
       catch (XmlException)
       {
-        return;  // Some other error than validation error, but anyway exit.
+        throw;  // Some other error than validation error, but anyway exit, and tell the caller.
       }
       if ( (validationPasser != null) && (validationPasser.Cancelled) )
         return;
