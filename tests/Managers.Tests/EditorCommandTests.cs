@@ -60,6 +60,21 @@ namespace PNMLManagers.Tests
             }
             var dependent = Nets.L(new wellformedfreechoice.IncidenceMatrix(doc.ContentAsSelection).giveDependentPlaces());
             Assert.Contains(nodes["p1"], dependent);
+
+            // A self-loop that takes two tokens and gives one back changes the marking: it stays.
+            doc = new PNMLDocument();
+            nodes = Nets.Build(doc, "t0>p0 t1<>p0");
+            foreach (PNMLTransPlaceArc arc in nodes["t1"].ConnectingArcs) arc.SetNrTokensConsumed(2);
+            Assert.False(new PNMLEditor().Of("identity transitions").Applies(doc.ContentAsSelection));
+
+            // Of two parallel places, the one holding more tokens goes; the other bounds the net.
+            for (int i = 0; i < 10; i++)
+            {
+                doc = new PNMLDocument();
+                Nets.Build(doc, "t0>pa* t0>pb pa>t1 pb>t1");
+                new PNMLEditor().Of("fusion of parallel places").Apply(doc.ContentAsSelection);
+                Assert.Equal("pb>t1 t0>pb", Nets.Arcs(doc));
+            }
         }
     }
 

@@ -19,8 +19,8 @@ namespace PNMLReductions.Berthelot
     }
 
     /// <summary>
-    /// Removes a transition whose input places and output places are the same set, meaning firing
-    /// it changes nothing.
+    /// Removes a transition whose input places and output places are the same set, each place
+    /// losing as many tokens as it gains, meaning firing it changes nothing.
     /// </summary>
     public class IdentityTransitionStep : PNMLReduction
     {
@@ -47,7 +47,7 @@ namespace PNMLReductions.Berthelot
 	    {
             foreach (PNMLPlace p in t.PreDerefSet)
             {
-                if (!t.PostDerefSet.Contains(p))
+                if (!t.PostDerefSet.Contains(p) || t.PreDerefBag.Count(p) != t.PostDerefBag.Count(p))
                 {
                     return false;
                 }

@@ -136,6 +136,11 @@ namespace PNMLReductions.Berthelot
 			}
 			{ // removing a place and its arcs from the one place of domain
 				PNMLNode placetoremove = mapping.Domain.Any(PNMLModifier.rndGen);
+				// Of the places parallel to it, the one with the most tokens goes, since the one with
+				// fewer tokens bounds the net the more.
+				foreach (PNMLNode p in mapping.Domain)
+					if (mapping.Of(p) == mapping.Of(placetoremove) && ((PNMLPlace)p).Marking.Count > ((PNMLPlace)placetoremove).Marking.Count)
+						placetoremove = p;
 				// Iterates a clone, because removing arcs would change the collection of
 				// connecting arcs.
 				foreach (PNMLArc arc in placetoremove.ConnectingArcsWithVirtual.Clone())
