@@ -277,8 +277,10 @@ namespace BririBex
         {
             if (!FitPaperToDiagram)
                 return;
-            // Relies on the enumerator already standing on the net about to be printed.
-            IPNMLNet net = prNetsToPrintEnumerator.Current;
+            // Relies on the enumerator already standing on the net about to be printed; a selection
+            // is printed as its own document.
+            IPNMLNet net = prDoc.PrinterSettings.PrintRange == PrintRange.Selection
+                ? ((PNML.IPNMLSelectionRO)selection).AsDocument : prNetsToPrintEnumerator.Current;
             System.Drawing.Size sz;
             // The bounding box can be empty, which would give a paper size of 0,0
             sz = net.ContentAsSelection.BoundingBox.Size;

@@ -222,8 +222,13 @@ Public Class PNMLPrinter
         If FitPaperToDiagram = False Then Return
 
         ' QueryPageSettings fires before each PrintPage, so Current is the net about to be
-        ' printed and the paper is sized to it.
-        Dim net As PNML.PNMLNet = prNetsToPrintEnumerator.Current
+        ' printed and the paper is sized to it; a selection is printed as its own document.
+        Dim net As PNML.PNMLNet
+        If prDoc.PrinterSettings.PrintRange = PrintRange.Selection Then
+            net = selection.AsDocument
+        Else
+            net = prNetsToPrintEnumerator.Current
+        End If
         Dim size As Size = net.ContentAsSelection.BoundingBox.Size
         ' paper has a minimum...
         size = New Size(Math.Max(size.Width, 1), Math.Max(size.Height, 1))

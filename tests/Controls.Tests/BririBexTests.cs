@@ -112,7 +112,7 @@ namespace Controls.Tests
             // A page holds a second net, and each net takes a sheet of its own.
             new PNMLPage(new Point(300, 50), new Size(40, 30), doc);
             Assert.True(printer.CanPrint(new PNMLSelection(doc)), "a printer is set up");
-            PreviewPageInfo[] pages = null, ranged = null;
+            PreviewPageInfo[] pages = null, ranged = null, fitted = null;
             Ui.During(() => printer.Preview(new PNMLSelection(doc)), () =>
             {
                 var f = Ui.OpenForm(_ => true);
@@ -131,11 +131,19 @@ namespace Controls.Tests
                 preview.Document.PrintController = controller;
                 preview.Document.Print();
                 ranged = controller.GetPreviewPageInfo();
+                // A selection printed on paper fitted to the diagram takes one sheet.
+                printer.FitPaperToDiagram = true;
+                preview.Document.PrinterSettings.PrintRange = PrintRange.Selection;
+                controller = new PreviewPrintController();
+                preview.Document.PrintController = controller;
+                preview.Document.Print();
+                fitted = controller.GetPreviewPageInfo();
                 f.Close();
                 return true;
             });
             Assert.Equal(2, pages.Length);
             Assert.Single(ranged);
+            Assert.Single(fitted);
             using (var page = new Bitmap(pages[0].Image))
             {
                 int dark = 0;
