@@ -131,10 +131,6 @@ Public Class ActualFiringSequenceHandler
                 Exit While
             End If
         End While
-        ' This runs after a failure too: the game is rewound to the initial marking and the export
-        ' position is reset.
-        _gameUndoer.UndoAll()
-        ReflectUndoAll()
 
         ' This suppresses only the summary; the rewind question above can still appear.
         If Not giveOutput Then Exit Sub
