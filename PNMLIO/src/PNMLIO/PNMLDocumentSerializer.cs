@@ -177,17 +177,8 @@ namespace PNMLIO
 
       // Parse document for root element at once:
       XmlDocument xmlDoc = new XmlDocument();
-      try
-      { xmlDoc.Load(rdr);
-      }
-      catch (XmlSchemaException)
-      {
-        throw;
-      }
-      catch (XmlException)
-      {
-        throw;  // Some other error than validation error, but anyway exit, and tell the caller.
-      }
+      // A read error, validation or other, reaches the caller.
+      xmlDoc.Load(rdr);
       if ( (validationPasser != null) && (validationPasser.Cancelled) )
         return;
 
